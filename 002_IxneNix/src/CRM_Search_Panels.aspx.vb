@@ -1,0 +1,29 @@
+''' <summary>
+''' Placeholder page with no server-side logic of its own.
+''' </summary>
+Public Class CRM_Search_Panels : Inherits System.Web.UI.Page
+
+#Region " Windows Form Designer generated code "
+
+	'This call is required by the Web Form Designer.
+	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+	End Sub
+
+	Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+		'CODEGEN: This method call is required by the Web Form Designer
+		'Do not modify it using the code editor.
+		InitializeComponent()
+	End Sub
+
+#End Region
+
+	''' <summary>
+	''' Does nothing on first load or on postback.
+	''' </summary>
+	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		'Put user code to initialize the page here
+
+	End Sub
+
+End Class
