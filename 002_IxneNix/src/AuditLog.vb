@@ -471,3 +471,7 @@ Public Class AuditLog
     End Function
 
 End Class
+
+Public Enum AuditLogChangeType
+    ActionNotification = 74
+End Enum

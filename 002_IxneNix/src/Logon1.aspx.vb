@@ -261,12 +261,12 @@ Public Class Logon1
 
     Public Function ModifyWebConfig(ByVal intSiteID As Integer, ByVal strSiteName As String, ByVal strSiteDSN As String) As Boolean
 
-        Dim myXMLDoc As New Xml.XmlDocument
-        Dim myHtmlNodeList As Xml.XmlNodeList
-        Dim myHtmlNode As Xml.XmlNode
-        Dim myXMLAttributeCollection As Xml.XmlAttributeCollection
-        Dim myXMLAttribute As Xml.XmlAttribute
-        Dim myXMLElement As Xml.XmlElement
+        Dim myXMLDoc As New System.Xml.XmlDocument
+        Dim myHtmlNodeList As System.Xml.XmlNodeList
+        Dim myHtmlNode As System.Xml.XmlNode
+        Dim myXMLAttributeCollection As System.Xml.XmlAttributeCollection
+        Dim myXMLAttribute As System.Xml.XmlAttribute
+        Dim myXMLElement As System.Xml.XmlElement
         Dim strAttributeName As String
 
         myXMLDoc.Load(Server.MapPath("Web.config"))

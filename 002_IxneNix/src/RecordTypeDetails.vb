@@ -928,3 +928,8 @@ Public Class RecordTypeDetails
 	End Class
 	
 End Class
+
+Public Enum RecordTypeEnum
+    hazard = 1
+    incident = 2
+End Enum

@@ -352,7 +352,7 @@ Public Class reporting_dashboard
         'This routine parses a OHS XML report template
         'Returns true if Report is parsed successfully, false on error
 
-        Dim oXMLReport As New Xml.XmlDocument
+        Dim oXMLReport As New System.Xml.XmlDocument
         Dim intRecordCount As Integer
         Dim oReportDetailCollection As XmlNodeList
         Dim oColumnNodes As XmlNodeList
