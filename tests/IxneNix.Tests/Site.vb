@@ -6,7 +6,9 @@ Imports System.Text.RegularExpressions
 Public Class Site
 
     Public Shared ReadOnly BaseURL As String = System.Configuration.ConfigurationManager.AppSettings("SiteURL")
+    Public Shared ReadOnly RepositoryRoot As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."))
     Public ReadOnly Cookies As New CookieContainer
+    Public Credentials As ICredentials
     Public LastURL As String = ""
     Public LastPage As String = ""
 
@@ -22,6 +24,7 @@ Public Class Site
         If Not strURL.StartsWith("http") Then strURL = BaseURL & strURL
         Dim oRequest As HttpWebRequest = CType(WebRequest.Create(strURL), HttpWebRequest)
         oRequest.CookieContainer = Cookies
+        oRequest.Credentials = Credentials
         oRequest.Method = strMethod
         oRequest.Timeout = 120000
         If Not bytBody Is Nothing Then

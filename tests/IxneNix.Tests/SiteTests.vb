@@ -1,0 +1,61 @@
+Imports System.IO
+
+' The site's shell: sign-on, the licence check, the site list, Windows sign-on and the upgrade check.
+Public Class SiteTests
+
+    <Fact>
+    Public Sub SignOnSetsTheSession()
+        Dim oSite As Site = Site.SignedOn()
+        Assert.EndsWith("/default.aspx", oSite.LastURL)
+        oSite.GetPage("navbar.aspx")
+        Assert.EndsWith("/navbar.aspx", oSite.LastURL)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsRefused()
+        Dim oSite As Site = Site.SignedOn("admin", "wrong")
+        Assert.Contains("Invalid credentials", oSite.LastPage)
+        oSite.GetPage("navbar.aspx")
+        Assert.Contains("denied.aspx", oSite.LastURL)
+    End Sub
+
+    <Fact>
+    Public Sub MainWithoutAValidLicenceKeyGoesToTheLicencePage()
+        Dim oSite As Site = Site.SignedOn()
+        oSite.GetPage("main.aspx")
+        Assert.Contains("License.aspx?error=1", oSite.LastURL)
+        Assert.Contains("Invalid License Key.", oSite.LastPage)
+    End Sub
+
+    <Fact>
+    Public Sub SignOnListsTheConfiguredSites()
+        Dim strPage As String = New Site().GetPage("logon1.aspx")
+        Assert.Matches("<option value=""1"">Head Office</option>", strPage)
+        Assert.Matches("<option value=""2"">Branch Office</option>", strPage)
+    End Sub
+
+    <Fact>
+    Public Sub WindowsSignOnSetsTheSession()
+        Dim oSite As New Site
+        oSite.Credentials = New Net.NetworkCredential("admin", "admin")
+        oSite.GetPage("ntautologon.aspx")
+        Assert.EndsWith("/default.aspx", oSite.LastURL)
+        oSite.Credentials = Nothing
+        oSite.GetPage("navbar.aspx")
+        Assert.EndsWith("/navbar.aspx", oSite.LastURL)
+    End Sub
+
+    <Fact>
+    Public Sub CheckForUpdatesShowsTheServiceAnswer()
+        Dim strVersions As String = Path.Combine(Site.RepositoryRoot, "stubs/ProductUpgrades/bin/Debug/net48/versions.xml")
+        Dim strHeld As String = File.ReadAllText(strVersions)
+        Try
+            Assert.Contains("is up to date", New Site().GetPage("CheckForUpdates.aspx"))
+            File.WriteAllText(strVersions, strHeld.Replace("version=""3.0.0.0""", "version=""3.1.0.0"""))
+            Assert.Contains("A newer version of IxneNix is available: 3.1.0.0", New Site().GetPage("CheckForUpdates.aspx"))
+        Finally
+            File.WriteAllText(strVersions, strHeld)
+        End Try
+    End Sub
+
+End Class
