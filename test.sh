@@ -3,6 +3,8 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build IxneNix.slnx -nologo -v q
+# the services the tests talk to, started when they aren't running
+(echo > /dev/tcp/127.0.0.1/8080) 2>/dev/null || run/site.sh
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
 mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
