@@ -657,8 +657,8 @@ Public Class RecordActionDetails
         ' and the reader code below turns that NULL into an empty string. The standalone lookup
         ' functions further down behave differently: they return "Unassigned" for a missing key.
         ' So the same ID can show as blank after a load and as "Unassigned" in an audit entry.
-        Dim strAssignedToSQL As String = "(SELECT FirstName FROM tbl_Contacts WHERE CID = tbl_Actions.LoggedByID) AS OHSFirstName, " & _
-                          "(SELECT Surname FROM tbl_Contacts WHERE CID = tbl_Actions.LoggedByID) AS OHSLastName, " & _
+        Dim strAssignedToSQL As String = "(SELECT FirstName FROM tbl_Contacts WHERE RecNum = tbl_Actions.LoggedByID) AS OHSFirstName, " & _
+                          "(SELECT Surname FROM tbl_Contacts WHERE RecNum = tbl_Actions.LoggedByID) AS OHSLastName, " & _
                           "(SELECT ActionType FROM tbl_ActionTypes WHERE ActionTypeID = tbl_Actions.ActionTypeID) AS ActionType, " & _
                           "(SELECT ActionStatus FROM tbl_ActionStatus WHERE ActionStatusID = tbl_Actions.ActionStatusID) AS ActionStatus, " & _
                           "(SELECT Risk FROM tbl_ActionRisk WHERE RiskID = tbl_Actions.RiskID) AS Risk, " & _

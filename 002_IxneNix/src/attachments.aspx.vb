@@ -180,6 +180,17 @@ Public Class attachments
 
     Public Function Delete_Attachment(ByVal _strUpdateGUID As String, ByVal _intRecordID As Integer, ByVal _intRecordTypeID As Integer, ByVal intActionCount As Integer, ByVal intSeqNum As Integer) As Integer
         Dim execute_count As Integer = 0
+        Dim objParams As SqlParameter()
+        If (_strUpdateGUID <> "") Then
+            ' A pending update's attachment is known by its GUID and sequence number
+            strSQL = "DELETE FROM tbl_RecordAuditAttach WHERE UpdateGUID = @UpdateGUID AND SeqNum = @SeqNum"
+            objParams = New SqlParameter() {New SqlParameter("@UpdateGUID", _strUpdateGUID), New SqlParameter("@SeqNum", intSeqNum)}
+        Else
+            strSQL = "DELETE FROM tbl_RecordAuditAttach WHERE ParentID = @ParentID AND ParentTypeID = @ParentTypeID AND ActionCount = @ActionCount AND SeqNum = @SeqNum"
+            objParams = New SqlParameter() {New SqlParameter("@ParentID", _intRecordID), New SqlParameter("@ParentTypeID", _intRecordTypeID), _
+                New SqlParameter("@ActionCount", intActionCount), New SqlParameter("@SeqNum", intSeqNum)}
+        End If
+        execute_count = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, objParams)
         Return execute_count
     End Function
 
