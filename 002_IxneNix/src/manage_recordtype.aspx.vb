@@ -271,4 +271,248 @@ Partial Class manage_recordtype
     ''' </summary>
     Dim hshSystemLabels As Hashtable
 
+    ''' <summary>
+    ''' On a first request this fills the form from the record type named by ?recordtypeid= (missing,
+    ''' 0 or unknown gives a new record type). On a postback it saves the form through
+    ''' RecordTypeDetails and, for hazards (1) and incidents (2), DefaultContactSlotSettings, then
+    ''' closes the window. Administrators only.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim intRecordTypeID As Integer = 0
+        Dim intLoop As Integer
+
+        strConnect = System.Configuration.ConfigurationSettings.AppSettings("DSN")
+        intSiteID = CInt(System.Configuration.ConfigurationSettings.AppSettings("SiteID"))
+        intAlertUnits = CInt(System.Configuration.ConfigurationSettings.AppSettings("AlertUnits"))
+        hshSystemLabels = Application("OHS_LABELS")
+        oSecurityCheck = New SecurityCheck
+        oRecordTypeDetails = New RecordTypeDetails
+        oContactSlotSettings = New DefaultContactSlotSettings
+        oSystemTools = New SystemTools
+        ' The three connection strings are shared by every instance of their class.
+        oRecordTypeDetails.ConnectionString = strConnect
+        oContactSlotSettings.ConnectionString = strConnect
+        oSystemTools.ConnectionString = strConnect
+
+        If Not (oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator) Then
+            Response.Redirect("denied.aspx")
+        End If
+
+        If Not Page.IsPostBack Then
+            ltPageTitle.Text = "Manage Record Type"
+            If IsNumeric(Request.QueryString("recordtypeid")) Then intRecordTypeID = CInt(Request.QueryString("recordtypeid"))
+            oRecordTypeDetails.RecordTypeID = intRecordTypeID
+            If Not oRecordTypeDetails.GetRecordTypeDetails() Then intRecordTypeID = 0
+            hdnRecordTypeID.Value = intRecordTypeID.ToString
+
+            txtRecordType.Text = oRecordTypeDetails.RecordType
+            txtRecordDesc.Text = oRecordTypeDetails.RecordDescription
+            txtPrimaryDisplayName.Text = oRecordTypeDetails.PrimaryDisplayName
+            txtPrimaryAdd.Text = oRecordTypeDetails.PrimaryAddress
+            txtPDisplayName.Text = oRecordTypeDetails.SecondaryDisplayName
+            txtSecondaryAdd.Text = oRecordTypeDetails.SecondaryAddress
+            txtSignature.Text = oRecordTypeDetails.Signature
+            cboxStatus.Checked = oRecordTypeDetails.Status
+            cboxOpenConfirmationOnAutoLog.Checked = oRecordTypeDetails.OpenConfirmationOnAutoLog
+            cboxOnlyWeekdays.Checked = oRecordTypeDetails.OnlyWeekdays
+            txtNewSubject.Text = oRecordTypeDetails.NewSubject
+            txtNewMessage.Text = oRecordTypeDetails.NewMessage
+            txtClosedSubject.Text = oRecordTypeDetails.ClosedSubject
+            txtClosedMessage.Text = oRecordTypeDetails.ClosedMessage
+            txtSignOffSubject.Text = oRecordTypeDetails.SignOffSubject
+            txtSignOffMessage.Text = oRecordTypeDetails.SignOffMessage
+            txtRWSubject.Text = oRecordTypeDetails.RWSubject
+            txtRWMessage.Text = oRecordTypeDetails.RWMessage
+            txtRIWSubject.Text = oRecordTypeDetails.RIWSubject
+            txtRIWMessage.Text = oRecordTypeDetails.RIWMessage
+            txtDDASubject.Text = oRecordTypeDetails.DDSubject
+            txtDDAMessage.Text = oRecordTypeDetails.DDMessage
+            txtRIAASubject.Text = oRecordTypeDetails.RIAASubject
+            txtRIAAMessage.Text = oRecordTypeDetails.RIAAMessage
+            txtESubject.Text = oRecordTypeDetails.ESubject
+            txtEMessage.Text = oRecordTypeDetails.EMessage
+            txtANSubject.Text = oRecordTypeDetails.ANSubject
+            txtANMessage.Text = oRecordTypeDetails.ANMessage
+            txtAENSubject.Text = oRecordTypeDetails.AENSubject
+            txtAENMessage.Text = oRecordTypeDetails.AENMessage
+
+            ' Alert thresholds are percentages of the time to the due date (AlertUnits 1) or days
+            ' (AlertUnits 0), as hazards.aspx and incidents.aspx read them.
+            For intLoop = 1 To 5
+                If intAlertUnits = 1 Then
+                    Set_NumberList(FindControl("lstAlert" & intLoop), 0, 100, 5, CallByName(oRecordTypeDetails, "Alert" & intLoop, CallType.Get))
+                    CType(FindControl("lblUnit" & intLoop), System.Web.UI.WebControls.Label).Text = "% of the time to the due date"
+                Else
+                    Set_NumberList(FindControl("lstAlert" & intLoop), 0, 30, 1, CallByName(oRecordTypeDetails, "Alert" & intLoop, CallType.Get))
+                    CType(FindControl("lblUnit" & intLoop), System.Web.UI.WebControls.Label).Text = "days before the due date"
+                End If
+                Dim txtColour As System.Web.UI.WebControls.TextBox = FindControl("txtAlert" & intLoop & "Colour")
+                txtColour.Text = CallByName(oRecordTypeDetails, "Alert" & intLoop & "Colour", CallType.Get)
+                If txtColour.Text <> "" Then txtColour.Style("background-color") = "#" & txtColour.Text
+            Next
+            Set_NumberList(lstDDAlert, 0, 2880, 60, oRecordTypeDetails.DDAlert)
+            Set_NumberList(lstStartHour, 0, 23, 1, oRecordTypeDetails.StartHour)
+            Set_NumberList(lstStartMin, 0, 55, 5, oRecordTypeDetails.StartMin)
+            Set_NumberList(lstEndHour, 0, 23, 1, oRecordTypeDetails.EndHour)
+            Set_NumberList(lstEndMin, 0, 55, 5, oRecordTypeDetails.EndMin)
+            oSystemTools.Set_ListBox(lstPriority, "SELECT PriorityID, PriorityDesc FROM tbl_Priority ORDER BY PriorityID", "PriorityID", "PriorityDesc", True, oRecordTypeDetails.PriorityStart)
+
+            If intRecordTypeID <> 0 Then
+                For Each oDueDate As RecordTypeDetails.DueDateSettings In oRecordTypeDetails.DueDates
+                    If oDueDate.PriorityID >= 1 And oDueDate.PriorityID <= 10 Then
+                        CType(FindControl("txtDisplayLabel" & oDueDate.PriorityID), System.Web.UI.HtmlControls.HtmlInputText).Value = oDueDate.DisplayLabel
+                        CType(FindControl("txtNumMins" & oDueDate.PriorityID), System.Web.UI.HtmlControls.HtmlInputText).Value = oDueDate.NumMins.ToString
+                        CType(FindControl("cboxAbsolute" & oDueDate.PriorityID), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked = oDueDate.AbsoluteMins
+                    End If
+                Next
+            End If
+
+            ' Only hazards (1) and incidents (2) have default contact slots.
+            If oContactSlotSettings.GetContactSlots(intRecordTypeID) Then
+                For Each oSlot As DefaultContactSlotSettings In oContactSlotSettings.ContactSlots
+                    Set_ContactSlot(oSlot, True)
+                Next
+                Set_SignOffHeadings(intRecordTypeID)
+            End If
+        Else
+            intRecordTypeID = CInt(hdnRecordTypeID.Value)
+            oRecordTypeDetails.RecordTypeID = intRecordTypeID
+            oRecordTypeDetails.RecordType = txtRecordType.Text
+            oRecordTypeDetails.RecordDescription = txtRecordDesc.Text
+            oRecordTypeDetails.PrimaryDisplayName = txtPrimaryDisplayName.Text
+            oRecordTypeDetails.PrimaryAddress = txtPrimaryAdd.Text
+            oRecordTypeDetails.SecondaryDisplayName = txtPDisplayName.Text
+            oRecordTypeDetails.SecondaryAddress = txtSecondaryAdd.Text
+            oRecordTypeDetails.Signature = txtSignature.Text
+            oRecordTypeDetails.Status = cboxStatus.Checked
+            oRecordTypeDetails.OpenConfirmationOnAutoLog = cboxOpenConfirmationOnAutoLog.Checked
+            oRecordTypeDetails.OnlyWeekdays = cboxOnlyWeekdays.Checked
+            oRecordTypeDetails.NewSubject = txtNewSubject.Text
+            oRecordTypeDetails.NewMessage = txtNewMessage.Text
+            oRecordTypeDetails.ClosedSubject = txtClosedSubject.Text
+            oRecordTypeDetails.ClosedMessage = txtClosedMessage.Text
+            oRecordTypeDetails.SignOffSubject = txtSignOffSubject.Text
+            oRecordTypeDetails.SignOffMessage = txtSignOffMessage.Text
+            oRecordTypeDetails.RWSubject = txtRWSubject.Text
+            oRecordTypeDetails.RWMessage = txtRWMessage.Text
+            oRecordTypeDetails.RIWSubject = txtRIWSubject.Text
+            oRecordTypeDetails.RIWMessage = txtRIWMessage.Text
+            oRecordTypeDetails.DDSubject = txtDDASubject.Text
+            oRecordTypeDetails.DDMessage = txtDDAMessage.Text
+            oRecordTypeDetails.RIAASubject = txtRIAASubject.Text
+            oRecordTypeDetails.RIAAMessage = txtRIAAMessage.Text
+            oRecordTypeDetails.ESubject = txtESubject.Text
+            oRecordTypeDetails.EMessage = txtEMessage.Text
+            oRecordTypeDetails.ANSubject = txtANSubject.Text
+            oRecordTypeDetails.ANMessage = txtANMessage.Text
+            oRecordTypeDetails.AENSubject = txtAENSubject.Text
+            oRecordTypeDetails.AENMessage = txtAENMessage.Text
+            For intLoop = 1 To 5
+                CallByName(oRecordTypeDetails, "Alert" & intLoop, CallType.Let, CInt(CType(FindControl("lstAlert" & intLoop), System.Web.UI.WebControls.ListControl).SelectedValue))
+                CallByName(oRecordTypeDetails, "Alert" & intLoop & "Colour", CallType.Let, CType(FindControl("txtAlert" & intLoop & "Colour"), System.Web.UI.WebControls.TextBox).Text)
+            Next
+            oRecordTypeDetails.DDAlert = CInt(lstDDAlert.SelectedValue)
+            oRecordTypeDetails.StartHour = CInt(lstStartHour.SelectedValue)
+            oRecordTypeDetails.StartMin = CInt(lstStartMin.SelectedValue)
+            oRecordTypeDetails.EndHour = CInt(lstEndHour.SelectedValue)
+            oRecordTypeDetails.EndMin = CInt(lstEndMin.SelectedValue)
+            oRecordTypeDetails.PriorityStart = CInt(Val(lstPriority.SelectedValue))
+
+            ' A priority is saved when its label or its minutes are filled in.
+            Dim colDueDates As New Collection
+            For intLoop = 1 To 10
+                Dim strLabel As String = Trim(CType(FindControl("txtDisplayLabel" & intLoop), System.Web.UI.HtmlControls.HtmlInputText).Value)
+                Dim strMins As String = Trim(CType(FindControl("txtNumMins" & intLoop), System.Web.UI.HtmlControls.HtmlInputText).Value)
+                If strLabel <> "" Or strMins <> "" Then
+                    Dim oDueDate As New RecordTypeDetails.DueDateSettings
+                    oDueDate.PriorityID = intLoop
+                    oDueDate.DisplayLabel = strLabel
+                    If IsNumeric(strMins) Then oDueDate.NumMins = CInt(strMins)
+                    oDueDate.AbsoluteMins = CType(FindControl("cboxAbsolute" & intLoop), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked
+                    colDueDates.Add(oDueDate)
+                End If
+            Next
+            oRecordTypeDetails.DueDates = colDueDates
+            intRecordTypeID = oRecordTypeDetails.SetRecordTypeDetails()
+
+            If oContactSlotSettings.GetContactSlots(intRecordTypeID) Then
+                For Each oSlot As DefaultContactSlotSettings In oContactSlotSettings.ContactSlots
+                    Set_ContactSlot(oSlot, False)
+                Next
+                oContactSlotSettings.SiteID = intSiteID
+                oContactSlotSettings.SetContactSlots(intRecordTypeID)
+            End If
+
+            Dim oClientUtils As New ClientUtils
+            oClientUtils.CloseThisWindow(Me)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Copies one contact slot (ContactSlotID 1 to 10) into its row of controls (blnLoad True) or
+    ''' back from them: label, default contact, and the New (Notification1), Closed (Notification2)
+    ''' and SignOff boxes of columns A to E (1 to 5).
+    ''' </summary>
+    Private Sub Set_ContactSlot(ByVal oSlot As DefaultContactSlotSettings, ByVal blnLoad As Boolean)
+        Dim intSlot As Integer = oSlot.ContactSlotID
+        Dim intColumn As Integer
+        Dim strColumn As String
+        If intSlot < 1 Or intSlot > 10 Then Exit Sub
+        Dim txtLabel As System.Web.UI.WebControls.TextBox = FindControl("txtContactLabel" & intSlot)
+        Dim hdnContact As System.Web.UI.HtmlControls.HtmlInputHidden = FindControl("hdnContactID" & intSlot)
+        If blnLoad Then
+            txtLabel.Text = oSlot.SystemLabel
+            hdnContact.Value = oSlot.RecNum.ToString
+            CType(FindControl("txtContactDefault" & intSlot), System.Web.UI.WebControls.TextBox).Text = oSlot.DefaultContact
+        Else
+            oSlot.SystemLabel = txtLabel.Text
+            oSlot.RecNum = CInt(Val(hdnContact.Value))
+        End If
+        For intColumn = 1 To 5
+            strColumn = Mid("ABCDE", intColumn, 1)
+            Set_SlotBox(oSlot, strColumn & "Notification1", FindControl("cboxNew" & intSlot & "_" & intColumn), blnLoad)
+            Set_SlotBox(oSlot, strColumn & "Notification2", FindControl("cBoxClosed" & intSlot & "_" & intColumn), blnLoad)
+            Set_SlotBox(oSlot, strColumn & "SignOff", FindControl("cboxSignOff" & intSlot & "_" & intColumn), blnLoad)
+        Next
+    End Sub
+
+    Private Sub Set_SlotBox(ByVal oSlot As DefaultContactSlotSettings, ByVal strProperty As String, ByVal cboxBox As System.Web.UI.WebControls.CheckBox, ByVal blnLoad As Boolean)
+        If blnLoad Then
+            cboxBox.Checked = CallByName(oSlot, strProperty, CallType.Get)
+        Else
+            CallByName(oSlot, strProperty, CallType.Let, cboxBox.Checked)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Headings of the slot columns A to E: hazards use them by level of risk (RiskID 1 to 4) and
+    ''' incidents by consequence (ConsequenceID 5 down to 1), as SystemTools reads them.
+    ''' </summary>
+    Private Sub Set_SignOffHeadings(ByVal intRecordTypeID As Integer)
+        If intRecordTypeID = 1 Then
+            lblSignOffSettings.Text = "Columns by level of risk"
+            strSQL = "SELECT RiskID AS ColumnID, Description AS Heading FROM tbl_LevelOfRisk WHERE RiskID BETWEEN 1 AND 5"
+        Else
+            lblSignOffSettings.Text = "Columns by consequence"
+            strSQL = "SELECT 6 - ConsequenceID AS ColumnID, ConsequenceDescriptor AS Heading FROM tbl_Consequence WHERE ConsequenceID BETWEEN 1 AND 5"
+        End If
+        For Each drRow As DataRow In SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL).Tables(0).Rows
+            CType(FindControl("lblSignOffHeading" & drRow("ColumnID")), System.Web.UI.WebControls.Label).Text = "" & drRow("Heading")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Fills a list with intFrom to intTo in steps of intStep, adds intValue when it is not one of
+    ''' them, and selects it.
+    ''' </summary>
+    Private Sub Set_NumberList(ByVal oList As System.Web.UI.WebControls.ListControl, ByVal intFrom As Integer, ByVal intTo As Integer, ByVal intStep As Integer, ByVal intValue As Integer)
+        Dim intLoop As Integer
+        oList.Items.Clear()
+        For intLoop = intFrom To intTo Step intStep
+            oList.Items.Add(intLoop.ToString)
+        Next
+        If oList.Items.FindByValue(intValue.ToString) Is Nothing Then oList.Items.Add(intValue.ToString)
+        oList.SelectedValue = intValue.ToString
+    End Sub
+
 End Class

@@ -54,6 +54,7 @@ Public Class recordtype_list
        Public Function Delete_RecordType(ByVal intRecordTypeID As Integer)
            Dim strSQL As String
            strSQL = "DELETE FROM tbl_RecordTypes WHERE RecordTypeID = " & intRecordTypeID.ToString
+           SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL)
        End Function
        Public Function Set_SystemRecordTypes()
            Dim dsRecordTypes As New DataSet

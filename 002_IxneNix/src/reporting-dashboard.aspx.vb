@@ -280,7 +280,7 @@ Public Class reporting_dashboard
                     field3.SelectedIndex = intLoop
                 End If
 
-                For intLoop = 2000 To 2020
+                For intLoop = 2000 To Year(Now) + 5
                     strListItem = intLoop.ToString()
                     field4.Items.Add(New ListItem(strListItem, strListItem))
                 Next
@@ -332,7 +332,7 @@ Public Class reporting_dashboard
                     field6.SelectedIndex = intLoop
                 End If
 
-                For intLoop = 2000 To 2020
+                For intLoop = 2000 To Year(Now) + 5
                     strListItem = intLoop.ToString()
                     field7.Items.Add(New ListItem(strListItem, strListItem))
                 Next

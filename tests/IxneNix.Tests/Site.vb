@@ -70,6 +70,8 @@ Public Class Site
             If strName = "" OrElse strType = "submit" OrElse strType = "button" OrElse strType = "image" OrElse strType = "file" Then Continue For
             If (strType = "checkbox" OrElse strType = "radio") AndAlso Not Regex.IsMatch(oMatch.Value, "\bchecked\b", RegexOptions.IgnoreCase) Then Continue For
             hshFields(strName) = WebUtility.HtmlDecode(Attribute(oMatch.Value, "value"))
+            ' A box with no value attribute posts "on", as browsers send it
+            If (strType = "checkbox" OrElse strType = "radio") AndAlso Not Regex.IsMatch(oMatch.Value, "\bvalue\s*=", RegexOptions.IgnoreCase) Then hshFields(strName) = "on"
         Next
         For Each oMatch As Match In Regex.Matches(LastPage, "<select\b([^>]*)>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim oOption As Match = Regex.Match(oMatch.Groups(2).Value, "<option\b[^>]*selected[^>]*>", RegexOptions.IgnoreCase)
@@ -77,7 +79,7 @@ Public Class Site
             If oOption.Success Then hshFields(Attribute("<x " & oMatch.Groups(1).Value & ">", "name")) = WebUtility.HtmlDecode(Attribute(oOption.Value, "value"))
         Next
         For Each oMatch As Match In Regex.Matches(LastPage, "<textarea\b([^>]*)>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            hshFields(Attribute("<x " & oMatch.Groups(1).Value & ">", "name")) = WebUtility.HtmlDecode(oMatch.Groups(2).Value)
+            hshFields(Attribute("<x " & oMatch.Groups(1).Value & ">", "name")) = WebUtility.HtmlDecode(Regex.Replace(oMatch.Groups(2).Value, "^\r?\n", "")) ' a browser drops the first line break
         Next
         Return hshFields
     End Function
