@@ -87,6 +87,7 @@ Public Class CRM_Contact
             Else
                 oOHSContacts.ID = 0
             End If
+            oOHSContacts.Get_ContactDetails()
             oOHSContacts.Title = lstTitle.SelectedItem.Value()
             oOHSContacts.FirstName = txtFirst.Text()
             oOHSContacts.MiddleName = txtMiddle.Text()

@@ -213,9 +213,8 @@ Public Class CRM_Search
 
             Dim strControlLabel As String
 
-            ' Keeps the path up to its last backslash, then appends the module path. For example,
-            ' "C:\site\" becomes "C:\site\\modules\CRM_Contacts\settings.xml".
-            strSettingsFile = Left(strPath, InStrRev(strPath, "\", -1)) + "\modules\CRM_Contacts\settings.xml"
+            ' The application folder plus the module path, with this platform's separator.
+            strSettingsFile = IO.Path.Combine(strPath, "modules", "CRM_Contacts", "settings.xml")
 
             x.Load(strSettingsFile)
 

@@ -613,7 +613,7 @@ Public Class OHSContacts
         blnRecordExists = False
 
         strSQL = "SELECT " & _
-        "CID, " & _
+        "CID, SiteID, " & _
         "DateEntered, " & _
         "LastUpdated, " & _
         "Username, " & _
@@ -688,6 +688,7 @@ Public Class OHSContacts
                 strTextCID = ""
             End If
 
+            If Not IsDBNull(dtrDataReader.Item("SiteID")) Then intSiteID = CInt(dtrDataReader.Item("SiteID"))
             If Not IsDbNull(dtrDataReader.Item("DateEntered")) Then
                 datDateEntered = CDate(dtrDataReader.Item("DateEntered"))
             End If

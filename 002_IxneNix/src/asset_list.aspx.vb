@@ -99,7 +99,7 @@ Public Class asset_list
             Case 5 : strOrderBy = "AssignedTo"
             Case 6 : strOrderBy = "BDepartment"
             Case 7 : strOrderBy = "Location"
-            Case 8 : strOrderBy = "Status"
+            Case 8 : strOrderBy = "AssetStatus"
             Case 9 : strOrderBy = "LastUpdated"
             Case Else : strOrderBy = "AssetDisplayID"
         End Select

@@ -248,14 +248,14 @@ Public Class record_assets
         strSQL = "SELECT dbo.tbl_RecordAssets.RecordID, dbo.tbl_RecordAssets.RecordTypeID, " &
                  "'Hazard' AS RecordType, dbo.tbl_Hazards.DateEntered, dbo.tbl_Hazards.Description " &
                  "FROM dbo.tbl_RecordAssets LEFT OUTER JOIN dbo.tbl_Hazards ON dbo.tbl_RecordAssets.RecordID = dbo.tbl_Hazards.HazardID " &
-                 "WHERE(dbo.tbl_RecordAssets.RecordTypeID = 1) And (dbo.tbl_RecordAssets.Removed = 0) " &
+                 "WHERE(dbo.tbl_RecordAssets.RecordTypeID = 1) And (dbo.tbl_RecordAssets.Removed = 0) AND (dbo.tbl_RecordAssets.AssetID = @AssetID) " &
                  "UNION " &
                  "SELECT dbo.tbl_RecordAssets.RecordID, dbo.tbl_RecordAssets.RecordTypeID, 'Incident' AS RecordType, dbo.tbl_Incidents.DateEntered, dbo.tbl_Incidents.Description FROM dbo.tbl_RecordAssets LEFT OUTER JOIN dbo.tbl_Incidents ON dbo.tbl_RecordAssets.RecordID = dbo.tbl_Incidents.IncidentID " &
-                 "WHERE (dbo.tbl_RecordAssets.RecordTypeID = 2) AND (dbo.tbl_RecordAssets.Removed = 0) " &
+                 "WHERE (dbo.tbl_RecordAssets.RecordTypeID = 2) AND (dbo.tbl_RecordAssets.Removed = 0) AND (dbo.tbl_RecordAssets.AssetID = @AssetID) " &
                  "ORDER BY dbo.tbl_RecordAssets.RecordID "
 
         Dim dsData As DataSet = New DataSet
-        dsData = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        dsData = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL, New SqlParameter("@AssetID", intAssetID))
         dgData.DataSource = dsData.Tables(0).DefaultView
         dgData.DataBind()
         dsData.Dispose()
