@@ -72,11 +72,12 @@ Public Class Session
     ' sp_reset_connection: back to a fresh login's state
     Public Sub Reset()
         If Trans > 0 Then Run("ROLLBACK") : Trans = 0
-        For Each t In Strings("SELECT name FROM sqlite_temp_master WHERE type = 'table'")
+        Dim temps = Strings("SELECT name FROM sqlite_temp_master WHERE type = 'table'")
+        For Each t In temps
             Run("DROP TABLE temp." & Qt(t))
         Next
+        If temps.Count > 0 Then Invalidate()
         Dmy = Settings.Dmy : NoCount = False : Identity = DBNull.Value : RowCount = 0
-        Invalidate()
     End Sub
 
     Sub Run(sql As String)
@@ -174,12 +175,12 @@ Public Class Session
     Public Sub ExecSql(sql As String, decl As String, args As List(Of Arg))
         Dim ps As IList(Of ProcedureParameter) = New List(Of ProcedureParameter)
         If Not String.IsNullOrWhiteSpace(decl) Then ps = DirectCast(Parse("CREATE PROCEDURE __p " & decl & " AS RETURN").Batches(0).Statements(0), ProcedureStatementBody).Parameters
-        Dim sc = BindParams(ps, args, "sp_executesql")
+        Dim sc = BindParams(ps, args, "sp_executesql"), saved = NoCount
         Depth += 1
         Try
             RunText(sql, sc)
         Finally
-            Depth -= 1
+            NoCount = saved : Depth -= 1
         End Try
         ReturnOutputs(sc, args)
     End Sub
@@ -377,7 +378,7 @@ Public Class Session
                 Dim name = c.SchemaObjectName.BaseIdentifier.Value
                 If c.Definition Is Nothing Then Throw g.Fail("CREATE TABLE AS SELECT")
                 Run(g.CreateTable(name, c.Definition, name.StartsWith("#"), seed))
-                If seed <> 1 Then Run("INSERT INTO sqlite_sequence (name, seq) VALUES (" & Lit(name) & ", " & (seed - 1) & ")")
+                If seed <> 1 Then Run("INSERT INTO " & If(name.StartsWith("#"), "temp", "main") & ".sqlite_sequence (name, seq) VALUES (" & Lit(name) & ", " & (seed - 1) & ")")
                 Invalidate()
             Case TypeOf st Is ViewStatementBody
                 Dim v = DirectCast(st, ViewStatementBody), cc As List(Of OC) = Nothing

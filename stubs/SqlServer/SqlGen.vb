@@ -137,7 +137,7 @@ Public Class SqlGen
         ElseIf TypeOf q Is BinaryQueryExpression Then
             Dim b = DirectCast(q, BinaryQueryExpression), c2 As List(Of OC) = Nothing
             Dim l = Member(b.FirstQueryExpression, cols), r = Member(b.SecondQueryExpression, c2)
-            Dim op = Select_(b.BinaryQueryExpressionType)
+            Dim op = SetOp(b.BinaryQueryExpressionType)
             sql = l & " " & op & If(b.All, " ALL ", " ") & r
             If cols IsNot Nothing AndAlso c2 IsNot Nothing Then
                 For i = 0 To Math.Min(cols.Count, c2.Count) - 1
@@ -150,7 +150,7 @@ Public Class SqlGen
         Return sql & OrderLimit(q.OrderByClause, q.OffsetClause, Nothing)
     End Function
 
-    Shared Function Select_(t As BinaryQueryExpressionType) As String
+    Shared Function SetOp(t As BinaryQueryExpressionType) As String
         Select Case t
             Case BinaryQueryExpressionType.Except : Return "EXCEPT"
             Case BinaryQueryExpressionType.Intersect : Return "INTERSECT"

@@ -36,9 +36,6 @@ Public Class Reader
     Public Function U16() As Integer
         Pos += 2 : Return BitConverter.ToUInt16(d, Pos - 2)
     End Function
-    Public Function I32() As Integer
-        Pos += 4 : Return BitConverter.ToInt32(d, Pos - 4)
-    End Function
     Public Function U32() As UInteger
         Pos += 4 : Return BitConverter.ToUInt32(d, Pos - 4)
     End Function
@@ -56,13 +53,13 @@ End Class
 Public Class TdsConn
     Implements IOut
     Shared ReadOnly ServerColl As Byte() = {&H9, &H4, &HD0, &H0, &H34}  ' SQL_Latin1_General_CP1_CI_AS
-    ReadOnly sock As Socket, ns As NetworkStream
+    ReadOnly ns As NetworkStream
     ReadOnly buf As New MemoryStream()
     Dim packetSize As Integer = 4096, packetId As Byte, lastDone As Long = -1
     Dim ses As Session
 
     Public Sub New(s As Socket)
-        sock = s : ns = New NetworkStream(s, True)
+        ns = New NetworkStream(s, True)
         s.NoDelay = True
     End Sub
 
@@ -184,8 +181,11 @@ Public Class TdsConn
         W32(number) : W8(1) : W8(level) : WUsStr(msg) : WBStr(server) : WBStr("") : W32(1)
     End Sub
 
-    Sub ErrorOut(ex As Exception)
+    ' Sends the error to the client and logs it with the start of the request
+    Sub ErrorOut(ex As Exception, request As String)
         Dim e = Session.ToError(ex)
+        If request.Length > 300 Then request = request.Substring(0, 300) & "..."
+        Console.Error.WriteLine("error " & e.Number & ": " & e.Message & " <- " & request.Replace(vbCr, " ").Replace(vbLf, " "))
         If e.Number = 50000 AndAlso Not TypeOf ex Is TSqlError Then Console.Error.WriteLine(ex.ToString())
         Message(&HAA, e.Number, e.Level, e.Message)
     End Sub
@@ -248,7 +248,7 @@ Public Class TdsConn
             ses.RunText(sql, New Scope())
             Finish(&HFD, 0)
         Catch ex As Exception
-            ErrorOut(ex)
+            ErrorOut(ex, sql)
             Token(&HFD, 2, 0, 0)
         End Try
     End Sub
@@ -276,18 +276,15 @@ Public Class TdsConn
                 Else
                     ret = ses.CallProc(name, args)
                 End If
+                Dim outs = args.Where(Function(a) a.IsOut).Select(Function(a) (a, ToWire(a.Tag, a.Value))).ToList()
                 W8(&H79) : W32(ret)
-                For i = 0 To args.Count - 1
-                    Dim a = args(i)
-                    If Not a.IsOut Then Continue For
-                    Dim ti = DirectCast(a.Tag, TI)
-                    Dim pname = If(a.Name, "")
-                    W8(&HAC) : W16(i) : WBStr(pname) : W8(1) : W32(0) : W16(1)
-                    WTypeInfo(ti) : WValue(ti, a.Value)
+                For Each o In outs
+                    W8(&HAC) : W16(args.IndexOf(o.a)) : WBStr(If(o.a.Name, "")) : W8(1) : W32(0) : W16(1)
+                    WTypeInfo(o.a.Tag) : WValue(o.a.Tag, o.Item2)
                 Next
                 Finish(&HFE, 0)
             Catch ex As Exception
-                ErrorOut(ex)
+                ErrorOut(ex, If(procId = 10 AndAlso args.Count > 0, Funcs.Str(args(0).Value), "EXEC " & name))
                 Token(&HFE, 2, 0, 0)
             End Try
         End While
