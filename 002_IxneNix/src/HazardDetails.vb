@@ -838,18 +838,18 @@ Public Class HazardDetails
 
         If oHazardDetailsNew.PriorityID <> oHazardDetailsOld.PriorityID Then
             strChanges = "Hazard Priority changed from<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetStatus(oHazardDetailsOld.PriorityID))) & "<br><br>to<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetStatus(oHazardDetailsNew.PriorityID)))
-            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 2, 0, _intSiteID, 121, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
+            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 1, 0, _intSiteID, 121, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
         End If
 
         If oHazardDetailsNew.DueDate <> oHazardDetailsOld.DueDate Then
             strChanges = "Hazard Due Date changed from<br><br>" & oHazardDetailsOld.DueDate.ToString & "<br><br>to<br><br>" & oHazardDetailsNew.DueDate.ToString
-            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 2, 0, _intSiteID, 122, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
+            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 1, 0, _intSiteID, 122, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
 
             ResetDueDateNotification(oHazardDetailsNew.HazardID)
         End If
         If oHazardDetailsNew.OwnerID <> oHazardDetailsOld.OwnerID Then
             strChanges = "Hazard Owner changed from<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetOwner(oHazardDetailsOld.OwnerID))) & "<br><br>to<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetOwner(oHazardDetailsNew.OwnerID)))
-            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 2, 0, _intSiteID, 123, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
+            intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 1, 0, _intSiteID, 123, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
         End If
         If oHazardDetailsNew.ConsequenceID <> oHazardDetailsOld.ConsequenceID Then
             strChanges = "Hazard Consequence changed from<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetConsequence(oHazardDetailsOld.ConsequenceID))) & "<br><br>to<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetConsequence(oHazardDetailsNew.ConsequenceID)))

@@ -101,7 +101,7 @@ Public Class LevelOfRisk
                 Case 1                                      'Hazard record.
                     dsData = systemTools.GetHazardContactSignOffRequirements(intRiskID, 0)
                 Case 2                                      'Incident record.
-                    dsData = systemTools.GetIncidentContactSignOffRequirements(intRiskID, 0)
+                    dsData = systemTools.GetIncidentContactSignOffRequirements(intConsequenceID, 0)
             End Select
             'Write the values to the arrays:
             For intI = 0 To dsData.Tables(0).Rows.Count - 1
