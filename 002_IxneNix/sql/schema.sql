@@ -485,14 +485,14 @@ VALUES (N'Hazard', N'Hazard reports', N'OHS Hazards', N'hazards@localhost', N'OH
   N'Action escalation [Hazard #[PARENTID]] [Action #[RECORDACTIONID]]', N'Action [RECORDACTIONID] on hazard [PARENTID] needs attention.',
   N'New hazard [Hazard #[HAZARDID]]', N'Hazard [HAZARDID] was logged: [HAZARDDESCRIPTION]',
   N'Hazard closed [Hazard #[HAZARDID]]', N'Hazard [HAZARDID] has been closed: [HAZARDDESCRIPTION]',
-  N'Sign off required [Hazard #[HAZARDID]]', N'Please sign off hazard [HAZARDID]: [HAZARDDESCRIPTION]', 9, 0, 17, 0, 1, 0),
+  N'Sign off required [Hazard #[HAZARDID]]', N'[HAZARDCONTACTFIRST] [HAZARDCONTACTLAST], please sign off hazard [HAZARDID]: [HAZARDDESCRIPTION]', 9, 0, 17, 0, 1, 0),
  (N'Incident', N'Incident reports', N'OHS Incidents', N'incidents@localhost', N'OHS Administrator', N'admin@localhost', 3, 1, 0, N'',
   N'Incident due soon [Incident #[INCIDENTID]]', N'Incident [INCIDENTID] ([INCIDENTDESCRIPTION]) is due on [INCIDENTDUEDATE].', 1440,
   N'Action assigned', N'An action has been assigned to you for incident [PARENTID]. Action number [RECORDACTIONID].',
   N'Action escalation [Incident #[PARENTID]] [Action #[RECORDACTIONID]]', N'Action [RECORDACTIONID] on incident [PARENTID] needs attention.',
   N'New incident [Incident #[INCIDENTID]]', N'Incident [INCIDENTID] was logged: [INCIDENTDESCRIPTION]',
   N'Incident closed [Incident #[INCIDENTID]]', N'Incident [INCIDENTID] has been closed: [INCIDENTDESCRIPTION]',
-  N'Sign off required [Incident #[INCIDENTID]]', N'Please sign off incident [INCIDENTID]: [INCIDENTDESCRIPTION]', 9, 0, 17, 0, 1, 0)
+  N'Sign off required [Incident #[INCIDENTID]]', N'[INCIDENTCONTACTFIRST] [INCIDENTCONTACTLAST], please sign off incident [INCIDENTID]: [INCIDENTDESCRIPTION]', 9, 0, 17, 0, 1, 0)
 INSERT INTO tbl_Status (StatusID, Status) VALUES (1, N'New'), (2, N'Open'), (3, N'Closed'), (4, N'In Progress'), (5, N'Pending Sign Off'),
   (6, N'Cancelled'), (7, N'Re-opened')
 INSERT INTO tbl_Priority (PriorityID, PriorityDesc) VALUES (1, N'Urgent'), (2, N'High'), (3, N'Medium'), (4, N'Low')

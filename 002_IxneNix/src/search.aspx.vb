@@ -314,8 +314,8 @@ SkipList:
                 intLoop = field3.Items.IndexOf(field3.Items.FindByValue(intTheMonth.ToString()))
                 If intLoop <> -1 Then field3.SelectedIndex = intLoop
 
-                ' 2000 to 2020 for the year control
-                For intLoop = 2000 To 2020
+                ' 2000 to five years past the current one for the year control
+                For intLoop = 2000 To Year(Now()) + 5
                     strText = intLoop.ToString()
                     field4.Items.Add(New ListItem(strText, strText))
                 Next
@@ -351,8 +351,8 @@ SkipList:
                 intLoop = field6.Items.IndexOf(field6.Items.FindByValue(intTheMonth.ToString()))
                 If intLoop <> -1 Then field6.SelectedIndex = intLoop
 
-                ' 2000 to 2020 for the year control
-                For intLoop = 2000 To 2020
+                ' 2000 to five years past the current one for the year control
+                For intLoop = 2000 To Year(Now()) + 5
                     strText = intLoop.ToString()
                     field7.Items.Add(New ListItem(strText, strText))
                 Next

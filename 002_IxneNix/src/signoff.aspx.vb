@@ -536,8 +536,8 @@ Public Class signoff
                                         strSubject = objRecordTypeDetails.SignOffSubject
                                         strMessage = objRecordTypeDetails.SignOffMessage
 
-                                        strSubject = objMail.ParseHazardMailText(oHazardDetails, intCounter, strSubject, intRegionID)
-                                        strMessage = objMail.ParseHazardMailText(oHazardDetails, intCounter, strMessage, intRegionID)
+                                        strSubject = objMail.ParseHazardMailText(oHazardDetails, intContactNumber, strSubject, intRegionID)
+                                        strMessage = objMail.ParseHazardMailText(oHazardDetails, intContactNumber, strMessage, intRegionID)
 
                                         Dim objAuditLog As New AuditLog
                                         objAuditLog.ConnectionString = strConnect
@@ -670,12 +670,12 @@ Public Class signoff
                                         strSubject = objRecordTypeDetails.SignOffSubject
                                         strMessage = objRecordTypeDetails.SignOffMessage
 
-                                        strSubject = objMail.ParseIncidentMailText(oIncidentDetails, intCounter, strSubject, intRegionID)
-                                        strMessage = objMail.ParseIncidentMailText(oIncidentDetails, intCounter, strMessage, intRegionID)
+                                        strSubject = objMail.ParseIncidentMailText(oIncidentDetails, intContactNumber, strSubject, intRegionID)
+                                        strMessage = objMail.ParseIncidentMailText(oIncidentDetails, intContactNumber, strMessage, intRegionID)
 
                                         Dim objAuditLog As New AuditLog
                                         objAuditLog.ConnectionString = strConnect
-                                        Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 1, 0, intSiteID, 242, intLoggedBy, strFrom, objRecordTypeDetails.PrimaryAddress, strMailTo, "", "", _
+                                        Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 2, 0, intSiteID, 242, intLoggedBy, strFrom, objRecordTypeDetails.PrimaryAddress, strMailTo, "", "", _
                                             strSubject, strMessage, "", 0, 0, 1, 1) ' %%% DATABASE OPERATION %%%
                                         objAuditLog = Nothing
 
@@ -690,7 +690,7 @@ Public Class signoff
                                         Dim objAuditLog As New AuditLog
                                         objAuditLog.ConnectionString = strConnect
                                         strFrom = "Incident Status changed from<br><br>" + oIncidentDetails.Status + "<br><br>to<br><br>Closed"
-                                        Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 1, 0, intSiteID, 88, 1, strFrom, "", "", "", "", _
+                                        Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 2, 0, intSiteID, 216, 1, strFrom, "", "", "", "", _
                                             "", "", "", 0, 0, 1, 1) ' %%% DATABASE OPERATION %%%
                                         objAuditLog = Nothing
                                         oIncidentDetails.Status = "Closed"
@@ -719,7 +719,7 @@ Public Class signoff
 
                                                 Dim objAuditLog As New AuditLog
                                                 objAuditLog.ConnectionString = strConnect
-                                                Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 1, 0, intSiteID, 241, 1, strFrom, objRecordTypeDetails.PrimaryAddress, strMailTo, "", "", _
+                                                Result = objAuditLog.Update_AuditLog(oIncidentDetails.IncidentID, 2, 0, intSiteID, 241, 1, strFrom, objRecordTypeDetails.PrimaryAddress, strMailTo, "", "", _
                                                     strSubject, strMessage, "", 0, 0, 1, 1) ' %%% DATABASE OPERATION %%%
                                                 objAuditLog = Nothing
 
