@@ -157,7 +157,7 @@ Public Class kbview
             xmlDoc.XmlResolver = Nothing
 
             Dim phypath As String = Request.PhysicalApplicationPath
-            Dim path As String = Left(phypath, InStrRev(phypath, "\")) & "\modules\helpdesk_kb\kbsettings.xml"
+            Dim path As String = System.IO.Path.Combine(phypath, "modules", "helpdesk_kb", "kbsettings.xml")
 
             xmlDoc.Load(path)
             Dim ndList As XmlNodeList

@@ -110,9 +110,9 @@ Public Class article_list
 
             If Not blnAdmin Then
                 If strAlpha <> "" Then
-			        strSQL = strSQL & " AND tbl_kbarticles.QueueID = " & intQueueID.ToString
+			        strSQL = strSQL & " AND tbl_kbarticles.RecordTypeID = " & intQueueID.ToString
                 Else
-			        strSQL = strSQL & " WHERE tbl_kbarticles.QueueID = " & intQueueID.ToString
+			        strSQL = strSQL & " WHERE tbl_kbarticles.RecordTypeID = " & intQueueID.ToString
                 End If
 		    End If
 

@@ -186,7 +186,7 @@ lblCustLabel3.Text = "Owner"
                 If IsNumeric(txtEventID.Value) Then
                     oEventDetails.EventID = CType(txtEventID.Value, Integer)
                     oEventDetails.EventTitle = txtTitle.Text
-                    oEventDetails.RecordType = lstOwner.Value
+                    oEventDetails.RecordTypeID = lstOwner.Value
                     oEventDetails.CategoryID = CType(lstCategory.Value, Integer)
                     oEventDetails.EventItem = txtEventItem.Text
                     If cboxPublish.Checked Then
@@ -328,7 +328,7 @@ lblCustLabel3.Text = "Owner"
                 If intCount <> -1 Then field3.SelectedIndex = intCount
 
                 'Year
-                For intCount = 2000 To 2020
+                For intCount = 2000 To Year(Now()) + 5
                     'is the value selected
                     strListValue = intCount.ToString
                     field4.Items.Add(New ListItem(strListValue, strListValue))
@@ -336,7 +336,7 @@ lblCustLabel3.Text = "Owner"
 
                 field4.DataBind()
                 intCount = field4.Items.IndexOf(field4.Items.FindByValue(strYear))
-                ' A year outside 2000 to 2020 is not in the list. The first year stays selected.
+                ' A year outside 2000 to five past the current one is not in the list. The first year stays selected.
                 If intCount <> -1 Then field4.SelectedIndex = intCount
 
             Case 2
@@ -374,7 +374,7 @@ lblCustLabel3.Text = "Owner"
                 If intCount <> -1 Then field6.SelectedIndex = intCount
 
                 'Year
-                For intCount = 2000 To 2020
+                For intCount = 2000 To Year(Now()) + 5
                     'is the value selected
                     strListValue = intCount.ToString
                     field7.Items.Add(New ListItem(strListValue, strListValue))
@@ -465,8 +465,8 @@ Public Function Set_Owners(ByVal intListValue As Integer)
         lstOwner.DataValueField = "RecordTypeID"
         lstOwner.DataTextField = "RecordType"
         lstOwner.DataBind()
-        ' Unlike the category list, this placeholder posts "-1", which is saved through
-        ' RecordType.
+        ' Unlike the category list, this placeholder posts "-1", which is saved as
+        ' RecordTypeID.
         lstOwner.Items.Insert(0, New ListItem("{ Select Below }", "-1"))
 
         If intListValue <> 0 Then

@@ -322,9 +322,9 @@ Public Class manage_news
                 intIndex = field3.Items.IndexOf(field3.Items.FindByValue(strTheMonth))
                 If intIndex <> -1 Then field3.SelectedIndex = intIndex
 
-                ' Only years 2000 to 2020 are offered. A date outside that range matches no item
+                ' Years 2000 to five past the current one are offered. A date outside that range matches no item
                 ' and no year is preselected.
-                For intIndex = 2000 To 2020 Step 1
+                For intIndex = 2000 To Year(Now()) + 5 Step 1
                     strDayDisplay = intIndex.ToString
                     field4.Items.Add(New ListItem(strDayDisplay, strDayDisplay))
                 Next
@@ -365,7 +365,7 @@ Public Class manage_news
                 intIndex = field6.Items.IndexOf(field6.Items.FindByValue(strTheMonth))
                 If intIndex <> -1 Then field6.SelectedIndex = intIndex
 
-                For intIndex = 2000 To 2020 Step 1
+                For intIndex = 2000 To Year(Now()) + 5 Step 1
                     strDayDisplay = intIndex.ToString
                     field7.Items.Add(New ListItem(strDayDisplay, strDayDisplay))
                 Next

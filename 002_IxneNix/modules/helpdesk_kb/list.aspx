@@ -1,0 +1,30 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="IxneNix.article_list" %>
+<html>
+<head><title>Articles</title>
+<script type="text/javascript">
+var oSelectedRow = null;
+function cmdSelect(oRow, strID, strTitle) {
+    if (oSelectedRow) oSelectedRow.style.backgroundColor = '';
+    oRow.style.backgroundColor = '#CCCCFF'; oSelectedRow = oRow;
+    parent.strSelectedID = strID; parent.strSelectedTitle = strTitle;
+}
+function cmdAlpha(n) {
+    var q = location.search.match(/recordtypeid=(\d*)/);
+    location.href = 'list.aspx?alpha=' + n + (q ? '&recordtypeid=' + q[1] : '');
+}
+</script>
+</head>
+<body>
+<p><script type="text/javascript">
+for (var i = 1; i <= 26; i++) document.write('<a href="javascript:cmdAlpha(' + i + ');">' + String.fromCharCode(64 + i) + '</a> ');
+</script><a href="javascript:cmdAlpha(27);">All</a></p>
+<asp:DataGrid id="dgArticles" runat="server" AutoGenerateColumns="false" OnItemDataBound="CheckArticle" Width="100%" CellPadding="3">
+<Columns>
+<asp:BoundColumn DataField="ArticleNum" HeaderText="Number" />
+<asp:BoundColumn DataField="ArticleTitle" HeaderText="Title" />
+<asp:BoundColumn DataField="RecordType" HeaderText="Record type" />
+<asp:TemplateColumn HeaderText="Last update"><ItemTemplate><asp:Label id="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid>
+</body>
+</html>
