@@ -1,14 +1,22 @@
 #!/usr/bin/env bash
 # Builds every part and runs every test under Mono: ./test.sh
+# The services the tests talk to (the site with its stand-ins, the mail servers) are started when
+# they aren't running, and stopped again afterwards if this script started them.
 set -e
 cd "$(dirname "$0")"
-dotnet build IxneNix.slnx -nologo -v q
-# the services the tests talk to, started when they aren't running
-(echo > /dev/tcp/127.0.0.1/8080) 2>/dev/null || run/site.sh
+dotnet build IxneNix.slnx -nologo -v q -nodeReuse:false -p:UseSharedCompilation=false
+started=""
+up() { (echo > /dev/tcp/127.0.0.1/$1) 2>/dev/null; }
+up 1433 || { run/sqlserver.sh; started="$started sqlserver"; }
+up 8080 || { run/site.sh; started="$started site"; }
+up 110 || { run/mail.sh; started="$started mail"; }
+# the services themselves stay stopped: the mail tests run their cycles
+run/services.sh config
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
+MONO_IOMAP=all mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
 status=$?
+for s in $started; do run/$s.sh stop; done
 python3 - <<'PY'
 import xml.etree.ElementTree as T
 a = T.parse('tests/results.xml').getroot().find('assembly')

@@ -16,6 +16,6 @@ cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe run/.state/ && cp run/fastcgi-mono
 MONO_IOMAP=all nohup mono run/.state/fastcgi-mono-server4.exe /applications=/:"$PWD/002_IxneNix" /socket=tcp:127.0.0.1:9000 \
     >run/.state/fastcgi.log 2>&1 &
 echo $! > run/.state/fastcgi.pid
-nginx -p "$PWD/" -c run/nginx.conf
+nginx -p "$PWD/" -c run/nginx.conf </dev/null >run/.state/nginx-start.log 2>&1
 for i in $(seq 90); do [ "$(curl -s -o /dev/null -w "%{http_code}" http://127.0.0.1:8080/about.aspx)" = 200 ] && break; sleep 1; done
 echo "site: http://127.0.0.1:8080/"

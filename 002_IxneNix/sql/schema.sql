@@ -470,6 +470,7 @@ GO
 INSERT INTO tbl_Counters (RecID, HazardID, IncidentID, MailID, IncidentTypeID, RecordActionID, TempAttachmentCount, CallID, UnmanagedContacts)
 VALUES (1, 0, 0, 0, 0, 0, 0, 0, 0)
 INSERT INTO tbl_ServiceState (RecID, MelleRio, ValreRa) VALUES (1, NULL, NULL)
+INSERT INTO tbl_POP3 (POP3ID, POP3Server, POP3Profile, POP3Password, Status) VALUES (1, N'127.0.0.1', N'mellerio', N'mellerio', 1)
 INSERT INTO tbl_kbcounters (RecID, ArticleCount) VALUES (1, 0)
 INSERT INTO tbl_Contacts (RecNum, CID, SiteID, DateEntered, LastUpdated, Username, Password, Title, FirstName, MiddleName, Surname, KnownAs,
   JobTitle, Company, BEmail, Status, IsUser, IsAdministrator, LogonStatus, CanRunReports, CanRunAdminReports, bCustom1, bCustom2, bCustom3, SysReplication)

@@ -1088,7 +1088,7 @@ Public Class MailOut
                 Select Case intAuditAction
                     ' ActionIDs not listed in any Case send nothing. blnSuccess stays True for
                     ' them, so their SendMail flag is still cleared below.
-                    Case 112, 115, 116, 117
+                    Case 112, 115, 116, 117, 124
                         'Required Feilds
                         If Not IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("Subject")) Then
                             strMailSubject = CType(sqlDsAuditLog.Tables(0).Rows(i)("Subject"), String)

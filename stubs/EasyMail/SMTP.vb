@@ -68,7 +68,8 @@ Namespace SMTP
             Dim html As String = String.Concat(BodyParts)
             Dim bb As New BodyBuilder With {.HtmlBody = html}
             For Each f As String In Attachments
-                bb.Attachments.Add(f)
+                ' named by the file's own name, also where the caller joined a Windows path (folder\name)
+                bb.Attachments.Add(f.Substring(f.LastIndexOfAny({"/"c, "\"c}) + 1), File.ReadAllBytes(f))
             Next
             m.Body = bb.ToMessageBody()
             For Each p As TextPart In m.BodyParts.OfType(Of TextPart)()
