@@ -9,7 +9,7 @@ started=""
 up() { (echo > /dev/tcp/127.0.0.1/$1) 2>/dev/null; }
 up 1433 || { run/sqlserver.sh; started="$started sqlserver"; }
 up 8080 || { run/site.sh; started="$started site"; }
-up 110 || { run/mail.sh; started="$started mail"; }
+{ up 110 && up 25; } || { run/mail.sh; started="$started mail"; }
 # the services themselves stay stopped: the mail tests run their cycles
 run/services.sh config
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)

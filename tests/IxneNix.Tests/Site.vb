@@ -1,6 +1,9 @@
 Imports System.Net
 Imports System.Text.RegularExpressions
 
+' The tests share one site and one database (record-type settings, the mail queue): one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' A browser for the tests: keeps the session cookies, and posts a page back with the hidden
 ' fields (__VIEWSTATE ...) that it was served, as a browser does.
 Public Class Site
