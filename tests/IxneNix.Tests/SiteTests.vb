@@ -20,6 +20,34 @@ Public Class SiteTests
     End Sub
 
     <Fact>
+    Public Sub DisabledAccountIsRefused()
+        Dim strUsername As String = "off" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim oUser As New IxneNix.OHSContacts With {.SiteID = 1, .Username = strUsername, .Password = "pw", .FirstName = "Otto", _
+            .Surname = strUsername, .IsUser = True, .LogonStatus = False, .Status = True}
+        oUser.Set_ContactDetails()
+        Assert.Contains("Account disabled", Site.SignedOn(strUsername, "pw").LastPage)
+    End Sub
+
+    <Fact>
+    Public Sub SetSiteRewritesTheSiteSettings()
+        Dim strConfig As String = Path.Combine(Site.RepositoryRoot, "002_IxneNix/Web.config")
+        Dim strHeld As String = File.ReadAllText(strConfig)
+        Try
+            Dim oSite As New Site
+            oSite.GetPage("logon1.aspx")
+            oSite.PostBack(New Hashtable From {{"lstSites", "2"}, {"btnSet", "Set site"}})
+            Dim oConfig As New Xml.XmlDocument
+            oConfig.Load(strConfig)
+            Dim Setting = Function(strKey As String) oConfig.SelectSingleNode("//appSettings/add[@key='" & strKey & "']/@value").Value
+            Assert.Equal("2", Setting("SiteID"))
+            Assert.Equal("Branch Office", Setting("AppTitle"))
+            Assert.Contains("Database=IxneNix2", Setting("DSN"))
+        Finally
+            File.WriteAllText(strConfig, strHeld)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MainWithoutAValidLicenceKeyGoesToTheLicencePage()
         Dim oSite As Site = Site.SignedOn()
         oSite.GetPage("main.aspx")
