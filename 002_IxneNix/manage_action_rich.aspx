@@ -96,6 +96,7 @@ function cmdLoad() {
 </div>
 </asp:Panel>
 <input type="button" value="Save" onclick="cmdSave(1);"> <input type="button" value="Save and close" onclick="cmdSave(2);">
+<input type="button" value="Print" onclick="window.open('printaction.aspx?recordactionid=' + document.getElementById('txtRecordActionID').value, 'print');">
 <input type="button" value="Close" onclick="top.window.close();">
 <input type="button" id="btnRefresh" runat="server" value="Refresh log" onclick="cmdRefreshLog();">
 <br><iframe id="frmActionLog" width="100%" height="200" frameborder="0"></iframe>

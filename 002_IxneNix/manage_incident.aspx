@@ -6,7 +6,7 @@ var intRecordTypeID = 2, strRecordField = 'hdnIncidentID', arrRichFields = ['hdn
 var arrContactTargets = { 5: ['txtReportedBy', 'hdnReportedByID'], 6: ['txtOwner', 'hdnOwnerID'], 7: ['txtPrimaryInvestigator', 'hdnPrimaryInvestigatorID'] };
 function cmdIncidentInit() { cmdInit(); f('frmIncidentTypes').src = 'incident_types.aspx?incidentid=' + recordID(); }
 function cmdPrint() { cmdOpen('printincident.aspx?incidentid=' + recordID(), 'print'); }
-function cmdLinkedHazards() { cmdOpen('Incident_Hazards.aspx?incidentid=' + recordID(), 'linkedhazards'); }
+function cmdLinkedHazards() { cmdOpen('HazardLinkMgr.aspx?incidentid=' + recordID(), 'linkedhazards'); }
 function cmdResetPrimaryInvestigator() { f('hdnPrimaryInvestigatorID').value = '0'; }
 function cmdSecondaryInvestigators() { cmdOpen('Secondary_Investigators.aspx', 'secondary', 420, 320); }
 </script>

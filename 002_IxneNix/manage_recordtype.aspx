@@ -10,9 +10,9 @@ function cmdContacts() {
     window.open('modules/CRM_Contacts/CRM_Search_Panels.aspx?mode=' + f('hdnRecordTypeID').value + '&rec=0', 'contacts', 'width=800,height=600,resizable=yes');
 }
 // Called by the contact search with the chosen contact for slot 1-10
-function cmdSetContact(strMode, strSlot, c) {
+function cmdAddContact(strMode, strSlot, c) {
     if (!f('hdnContactID' + strSlot)) return;
-    f('hdnContactID' + strSlot).value = c.RecNum; f('txtContactDefault' + strSlot).value = c.FirstName + ' ' + c.Surname;
+    f('hdnContactID' + strSlot).value = c.ID; f('txtContactDefault' + strSlot).value = c.FirstName + ' ' + c.Surname;
 }
 function cmdClearContact(n) { f('hdnContactID' + n).value = '0'; f('txtContactDefault' + n).value = ''; }
 function cmdOK() { document.getElementById('Form1').submit(); }

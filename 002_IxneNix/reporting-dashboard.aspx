@@ -51,8 +51,8 @@ function cmdDate(strDay, strMonth, strYear) {
 }
 function cmdSubmit(strPrint, strTarget) {
     if (f('txtReport').value == '') { alert('Choose a report first'); return; }
-    f('startDate').value = cmdDate('field2', 'field3', 'field4');
-    f('endDate').value = cmdDate('field5', 'field6', 'field7');
+    f('startDate').value = cmdDate('field2', 'field3', 'field4') + ' 00:00:00';
+    f('endDate').value = cmdDate('field5', 'field6', 'field7') + ' 23:59:59';
     var oForm = document.forms[0];
     f('txtPrint').value = strPrint; oForm.target = strTarget; oForm.submit();
     f('txtPrint').value = '0'; oForm.target = '';
