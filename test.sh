@@ -14,7 +14,7 @@ up 8080 || { run/site.sh; started="$started site"; }
 run/services.sh config
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-MONO_IOMAP=all mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
+MONO_IOMAP=all timeout 1500 mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
 status=$?
 for s in $started; do run/$s.sh stop; done
 python3 - <<'PY'

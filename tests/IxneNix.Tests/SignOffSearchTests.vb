@@ -122,7 +122,8 @@ Public Class SignOffSearchTests
         Assert.Contains("Incident sign off for Slot3", CStr(Assert.Single(tblAudit.Select("ActionID = 242"))("Notes")))
         Assert.Single(tblAudit.Select("ActionID = 216"))
         Assert.Equal("slot3@localhost", Assert.Single(tblAudit.Select("ActionID = 241"))("MailTo"))
-        Assert.Empty(Audit(intIncidentID, 1).Select("ActionID IN (88, 216, 241, 242)"))
+        ' a hazard of the same number may carry its own 88 rows: only incident codes count here
+        Assert.Empty(Audit(intIncidentID, 1).Select("ActionID IN (216, 241, 242)"))
         Assert.Equal(-1, CInt(Value("SELECT SignOff FROM tbl_Incidents WHERE IncidentID = @ID", intIncidentID)))
         Assert.Equal(3, CInt(Value("SELECT StatusID FROM tbl_Incidents WHERE IncidentID = @ID", intIncidentID)))
     End Sub

@@ -12,6 +12,7 @@ Public Class Site
     Public Shared ReadOnly RepositoryRoot As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."))
     Public ReadOnly Cookies As New CookieContainer
     Public Credentials As ICredentials
+    Public FollowRedirects As Boolean = True
     Public LastURL As String = ""
     Public LastPage As String = ""
 
@@ -28,6 +29,7 @@ Public Class Site
         Dim oRequest As HttpWebRequest = CType(WebRequest.Create(strURL), HttpWebRequest)
         oRequest.CookieContainer = Cookies
         oRequest.Credentials = Credentials
+        oRequest.AllowAutoRedirect = FollowRedirects
         oRequest.Method = strMethod
         oRequest.Timeout = 120000
         If Not bytBody Is Nothing Then

@@ -35,6 +35,8 @@ Public Class SiteTests
         Try
             Dim oSite As New Site
             oSite.GetPage("logon1.aspx")
+            ' the site restarts on its new settings: the redirect to logon1.aspx is not followed
+            oSite.FollowRedirects = False
             oSite.PostBack(New Hashtable From {{"lstSites", "2"}, {"btnSet", "Set site"}})
             Dim oConfig As New Xml.XmlDocument
             oConfig.Load(strConfig)
@@ -44,6 +46,18 @@ Public Class SiteTests
             Assert.Contains("Database=IxneNix2", Setting("DSN"))
         Finally
             File.WriteAllText(strConfig, strHeld)
+            ' the site restarts on the restored settings before the next test
+            For intTry As Integer = 1 To 30
+                Threading.Thread.Sleep(1000)
+                Try
+                    Dim oRequest As Net.HttpWebRequest = Net.WebRequest.Create(Site.BaseURL & "about.aspx")
+                    oRequest.Timeout = 10000
+                    Using oResponse As Net.WebResponse = oRequest.GetResponse(), oReader As New StreamReader(oResponse.GetResponseStream())
+                        If oReader.ReadToEnd().Contains("IxneNix") Then Exit For
+                    End Using
+                Catch ex As Net.WebException
+                End Try
+            Next
         End Try
     End Sub
 
