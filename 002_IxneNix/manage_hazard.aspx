@@ -38,7 +38,7 @@ function cmdLevelOfRisk(blnSetSlots) {
 <input type="button" value="Log" onclick="cmdActionLog();" />
 <img id="imgAttachment" runat="server" src="images/attachments.gif" width="16" height="16" alt="Attach a file" onclick="cmdAttachment();" style="cursor:pointer" />
 <img id="imgAttachmentSpacer" runat="server" src="images/blank.gif" width="8" height="16" alt="" />
-<img id="imgUpdateRecord" runat="server" src="images/update.gif" width="16" height="16" alt="Add an attachment" onclick="cmdUpdateRecord();" style="cursor:pointer" />
+<img id="imgUpdateRecord" runat="server" src="images/update.gif" width="16" height="16" alt="Attachments" onclick="cmdUpdateRecord();" style="cursor:pointer" />
 <span id="spnNumTabs1" style="display:none"><asp:Literal id="ltNumTabs1" runat="server" /></span>
 <table cellspacing="4" style="cursor:pointer"><tr><asp:Literal id="ltTab1" runat="server" /><asp:Literal id="ltTab2" runat="server" /><asp:Literal id="ltTab3" runat="server" /><asp:Literal id="ltTab4" runat="server" /><asp:Literal id="ltTab5" runat="server" /><asp:Literal id="ltTab6" runat="server" /><asp:Literal id="ltTab7" runat="server" /></tr></table>
 

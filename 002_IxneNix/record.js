@@ -98,7 +98,7 @@ function cmdResetReportedBy() { f('hdnReportedByID').value = '0'; }
 function cmdClearOwner() { f('txtOwner').value = ''; f('hdnOwnerID').value = '0'; }
 
 function cmdAttachment() { cmdOpen('AttachmentMgr.aspx?recordid=' + recordID() + '&recordtypeid=' + intRecordTypeID + '&UpdateGuid=' + f('hdnUpdateGUID').value, 'attach', 500, 300); }
-function cmdUpdateRecord() { cmdOpen('AttachmentMgr.aspx?recordid=' + recordID() + '&recordtypeid=' + intRecordTypeID, 'attach', 500, 300); }
+function cmdUpdateRecord() { cmdOpen('attachments.aspx?recordid=' + recordID() + '&recordtypeid=' + intRecordTypeID, 'attach', 500, 300); }
 function cmdRefreshAttachments() { f('frmAttachments').src = f('frmAttachments').src; }
 function cmdNewAction() { cmdOpen('manage_action_rich.aspx?parentid=' + recordID() + '&parenttypeid=' + intRecordTypeID + '&recordactionid=0', 'action', 900, 700); }
 function cmdActionLog() { cmdOpen('action_log.aspx?parentid=' + recordID() + '&parenttypeid=' + intRecordTypeID, 'actionlog'); }
