@@ -12,9 +12,13 @@ up 8080 || { run/site.sh; started="$started site"; }
 { up 110 && up 25; } || { run/mail.sh; started="$started mail"; }
 # the services themselves stay stopped: the mail tests run their cycles
 run/services.sh config
-runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+# the runner runs beside the tests, in their AppDomain and with their settings: Mono can hang
+# unloading a test AppDomain whose timers are still scheduled
+out=tests/IxneNix.Tests/bin/Debug/net48
+cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.{console.exe,runner.utility.net452.dll,runner.reporters.net452.dll} $out/
+cp $out/IxneNix.Tests.dll.config $out/xunit.console.exe.config
 set +e
-MONO_IOMAP=all timeout 1500 mono "$runner" tests/IxneNix.Tests/bin/Debug/net48/IxneNix.Tests.dll -noshadow -xml tests/results.xml
+MONO_IOMAP=all timeout 1500 mono $out/xunit.console.exe $out/IxneNix.Tests.dll -noshadow -noappdomain -xml tests/results.xml
 status=$?
 for s in $started; do run/$s.sh stop; done
 python3 - <<'PY'

@@ -8,9 +8,6 @@ Public Class ActionAttachmentTests
 
     Private Shared ReadOnly strDSN As String = System.Configuration.ConfigurationManager.AppSettings("DSN")
 
-    Private Shared Function Query(ByVal strSQL As String, ByVal ParamArray arrParams() As SqlParameter) As DataTable
-        Return SqlHelper.ExecuteDataset(strDSN, CommandType.Text, strSQL, arrParams).Tables(0)
-    End Function
 
     Private Shared Function AdminID() As Integer
         Return CInt(Query("SELECT RecNum FROM tbl_Contacts WHERE Username = 'admin'").Rows(0)(0))

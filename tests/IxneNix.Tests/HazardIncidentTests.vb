@@ -7,9 +7,6 @@ Public Class HazardIncidentTests
 
     Private Shared ReadOnly DSN As String = System.Configuration.ConfigurationManager.AppSettings("DSN")
 
-    Private Shared Function Scalar(ByVal strSQL As String) As Object
-        Return SqlHelper.ExecuteDataset(DSN, CommandType.Text, strSQL).Tables(0).Rows(0)(0)
-    End Function
 
     Private Shared Function AuditCount(ByVal intParentID As Integer, ByVal intParentTypeID As Integer, ByVal intActionID As Integer) As Integer
         Return CInt(Scalar("SELECT COUNT(*) FROM tbl_RecordAudit WHERE ParentID = " & intParentID & " AND ParentTypeID = " & intParentTypeID & " AND ActionID = " & intActionID))

@@ -6,12 +6,6 @@ Imports IxneNix
 ' Knowledge base, hot news, events and the calendar through the running site.
 Public Class KnowledgeNewsEventTests
 
-    Private Shared ReadOnly DSN As String = System.Configuration.ConfigurationManager.AppSettings("DSN")
-
-    Private Shared Function Scalar(ByVal strSQL As String) As Object
-        Return SqlHelper.ExecuteDataset(DSN, CommandType.Text, strSQL).Tables(0).Rows(0)(0)
-    End Function
-
     ' A title starting with strLetter and a word found nowhere else
     Private Shared Function Unique(ByVal strLetter As String) As String
         Return strLetter & "w" & Guid.NewGuid().ToString("N").Substring(0, 10)

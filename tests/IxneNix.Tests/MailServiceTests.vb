@@ -17,9 +17,6 @@ Public Class MailServiceTests
     Private Shared ReadOnly strDSN As String = System.Configuration.ConfigurationManager.AppSettings("DSN")
     Private Shared ReadOnly oSettings As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(System.Configuration.ConfigurationManager.AppSettings("RegistryKeyName"))
 
-    Private Shared Function Query(ByVal strSQL As String, ByVal ParamArray arrParams() As SqlParameter) As DataTable
-        Return SqlHelper.ExecuteDataset(strDSN, CommandType.Text, strSQL, arrParams).Tables(0)
-    End Function
 
     Private Shared Function Admin() As DataRow
         Return Query("SELECT RecNum, BEmail FROM tbl_Contacts WHERE Username = 'admin'").Rows(0)

@@ -8,9 +8,6 @@ Public Class ReportRecordTypeTests
 
     Private Shared ReadOnly DSN As String = System.Configuration.ConfigurationManager.AppSettings("DSN")
 
-    Private Shared Function Scalar(ByVal strSQL As String) As Object
-        Return SqlHelper.ExecuteDataset(DSN, CommandType.Text, strSQL).Tables(0).Rows(0)(0)
-    End Function
 
     ' A name starting with strLetter and a word found nowhere else
     Private Shared Function Unique(ByVal strLetter As String) As String

@@ -131,6 +131,16 @@ Public Class Site
         End Function
     End Class
 
+    ' The tests' own look-ups in the site's database
+    Public Shared Function Query(ByVal strSQL As String, ByVal ParamArray arrParams() As SqlClient.SqlParameter) As DataTable
+        Return Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteDataset(System.Configuration.ConfigurationManager.AppSettings("DSN"), _
+            CommandType.Text, strSQL, arrParams).Tables(0)
+    End Function
+
+    Public Shared Function Scalar(ByVal strSQL As String, ByVal ParamArray arrParams() As SqlClient.SqlParameter) As Object
+        Return Query(strSQL, arrParams).Rows(0)(0)
+    End Function
+
     Public Shared Function Attribute(ByVal strTag As String, ByVal strName As String) As String
         Dim oMatch As Match = Regex.Match(strTag, "\b" & strName & "\s*=\s*(?:""([^""]*)""|'([^']*)'|([^\s>]+))", RegexOptions.IgnoreCase)
         If Not oMatch.Success Then Return ""
