@@ -759,6 +759,7 @@ Public Class MailIn
             ' Here we log the Standard Mail as a new mail and record the audit log and attachments
 
             AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Message is a new record")
+            x = 0
             blnOnline = False
             strObjBody = Utils.RemoveNulls(strObjBody)
 

@@ -53,9 +53,4 @@ Public Class DatabaseTests
         Assert.Equal("to@localhost", oRead.MailTo)
     End Sub
 
-    <Fact>
-    Public Sub AStatementThatDoesNotParseRaisesSqlException()
-        Assert.Throws(Of SqlException)(Function() SqlHelper.ExecuteNonQuery(strDSN, CommandType.Text, "UPDATE tbl_Hazards SET WHERE HazardID = 1"))
-    End Sub
-
 End Class

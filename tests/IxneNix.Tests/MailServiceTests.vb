@@ -169,22 +169,27 @@ Public Class MailServiceTests
         Assert.Empty(Collect(strSubject))
     End Sub
 
+    ' Untagged mail, and mail tagged with a hazard that doesn't exist, are filed as new mail (ParentTypeID 0)
     <Fact>
     Public Sub UntaggedMailIsFiledAsNewMail()
-        Dim strSubject As String = Unique("Loose rail")
-        Deliver(strSubject, "<p>" & strSubject & " on level 2.</p>", "rail.txt", System.Text.Encoding.ASCII.GetBytes("photo"))
+        For Each strSubject As String In {Unique("Loose rail"), Unique("RE: [Hazard #999999] Loose rail")}
+            Deliver(strSubject, "<p>" & strSubject & " on level 2.</p>", "rail.txt", System.Text.Encoding.ASCII.GetBytes("photo"))
 
-        FileCycle()
-        Dim tblMail As DataTable = Query("SELECT * FROM tbl_Mailbox WHERE Subject = @S", New SqlParameter("@S", strSubject))
-        Assert.Equal(1, tblMail.Rows.Count)
-        Assert.Equal("ann@example.com", tblMail.Rows(0)("MailFrom"))
-        Assert.Equal("safety@localhost", tblMail.Rows(0)("MailTo"))
-        Dim intActionCount As Integer = CInt(Query("SELECT ActionCount FROM tbl_RecordAudit WHERE ParentID = @P AND ParentTypeID = 0 AND ActionID = 300", _
-            New SqlParameter("@P", tblMail.Rows(0)("MailID"))).Rows(0)(0))
-        Assert.Equal("rail.txt", Query("SELECT Filename FROM tbl_RecordAuditAttach WHERE ActionCount = " & intActionCount).Rows(0)(0))
-        Dim strPage As String = Site.SignedOn().GetPage("email_details.aspx?mailid=" & tblMail.Rows(0)("MailID"))
-        Assert.Contains(strSubject & " on level 2.", strPage)
-        Assert.Contains("rail.txt", strPage)
+            FileCycle()
+            Dim tblMail As DataTable = Query("SELECT * FROM tbl_Mailbox WHERE Subject = @S", New SqlParameter("@S", strSubject))
+            Assert.Equal(1, tblMail.Rows.Count)
+            Assert.Equal("ann@example.com", tblMail.Rows(0)("MailFrom"))
+            Assert.Equal("safety@localhost", tblMail.Rows(0)("MailTo"))
+            Dim tblAudit As DataTable = Query("SELECT ActionCount, ParentID, ParentTypeID FROM tbl_RecordAudit WHERE Subject = @S", New SqlParameter("@S", strSubject))
+            Assert.Equal(1, tblAudit.Rows.Count)
+            Assert.Equal(CInt(tblMail.Rows(0)("MailID")), CInt(tblAudit.Rows(0)("ParentID")))
+            Assert.Equal(0, CInt(tblAudit.Rows(0)("ParentTypeID")))
+            Assert.Equal("rail.txt", Query("SELECT Filename FROM tbl_RecordAuditAttach WHERE ActionCount = " & tblAudit.Rows(0)("ActionCount")).Rows(0)(0))
+            Dim oSite As Site = Site.SignedOn()
+            Dim strPage As String = oSite.GetPage("email_details.aspx?mailid=" & tblMail.Rows(0)("MailID"))
+            Assert.Contains(strSubject & " on level 2.", strPage)
+            Assert.Equal("photo", System.Text.Encoding.ASCII.GetString(oSite.GetBytes(System.Net.WebUtility.HtmlDecode(System.Text.RegularExpressions.Regex.Match(strPage, "getattachment.aspx[^'""]*").Value))))
+        Next
         AssertStamped("MelleRio")
     End Sub
 
