@@ -19,9 +19,9 @@
 <tr><td valign="top"><b>Received by</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.ReceivedBy) %></td></tr>
 <tr><td valign="top"><b>Owner</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.Owner) %></td></tr>
 <tr><td valign="top"><b>Description</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.Description) %></td></tr>
-<tr><td valign="top"><b>Details</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.Details) %></td></tr>
-<tr><td valign="top"><b>Suggestion</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.Suggestion) %></td></tr>
-<tr><td valign="top"><b>Notes</b></td><td><%# HttpUtility.HtmlEncode(oHazardDetails.Notes) %></td></tr>
+<tr><td valign="top"><b>Details</b></td><td><%# oHazardDetails.Details %></td></tr>
+<tr><td valign="top"><b>Suggestion</b></td><td><%# oHazardDetails.Suggestion %></td></tr>
+<tr><td valign="top"><b>Notes</b></td><td><%# oHazardDetails.Notes %></td></tr>
 </table>
 <h4><asp:Label id="lblLabel2" Text="Risk assessment" runat="server" /></h4>
 <table>

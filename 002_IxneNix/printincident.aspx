@@ -7,7 +7,7 @@
 <h4><asp:Label id="lblLabel1" Text="Incident details" runat="server" /></h4>
 <table>
 <tr><td valign="top"><b>Reference No.</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.ReferenceNum) %></td></tr>
-<tr><td valign="top"><b>Location</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Location) %></td></tr>
+<tr><td valign="top"><b>Location</b></td><td><%# oIncidentDetails.Location %></td></tr>
 <tr><td valign="top"><b>Status</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Status) %></td></tr>
 <tr><td valign="top"><b>Date of incident</b></td><td><%# IncidentDate %></td></tr>
 <tr><td valign="top"><b>Logged</b></td><td><%# DateEntered %></td></tr>
@@ -18,14 +18,12 @@
 <tr><td valign="top"><b>Received by</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.ReceivedBy) %></td></tr>
 <tr><td valign="top"><b>Owner</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Owner) %></td></tr>
 <tr><td valign="top"><b>Description</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Description) %></td></tr>
-<tr><td valign="top"><b>Details</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Details) %></td></tr>
-<tr><td valign="top"><b>Witness</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Witness) %></td></tr>
+<tr><td valign="top"><b>Details</b></td><td><%# oIncidentDetails.Details %></td></tr>
+<tr><td valign="top"><b>Witness</b></td><td><%# oIncidentDetails.Witness %></td></tr>
 </table>
 <h4><asp:Label id="lblLabel2" Text="Outcome and investigation" runat="server" /></h4>
 <table>
 <tr><td valign="top"><b>Consequence</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Consequence) %></td></tr>
-<tr><td valign="top"><b>Likelihood</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Likelihood) %></td></tr>
-<tr><td valign="top"><b>Level of risk</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.LevelOfRisk) %></td></tr>
 <tr><td valign="top"><b>Primary investigator</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.PrimaryInvestigator) %></td></tr>
 <tr><td valign="top"><b>Question 1</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Question1Response) %></td></tr>
 <tr><td valign="top"><b>Question 2</b></td><td><%# HttpUtility.HtmlEncode(oIncidentDetails.Question2Response) %></td></tr>

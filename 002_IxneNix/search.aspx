@@ -9,6 +9,7 @@ function cmdSetDates() {
 }
 function cmdSearch() { el('txtPageNum').value = '1'; el('txtDir').value = '0'; cmdSetDates(); el('Form1').submit(); }
 function cmdPage(intDir) { el('txtDir').value = intDir; cmdSetDates(); el('Form1').submit(); }
+function cmdSort(intOrderBy) { el('txtOrderByID').value = intOrderBy; cmdPage(0); }
 function cmdChangeRecordType() { el('hdnChangeRecordType').value = el('lstRecordType').value; el('Form1').submit(); }
 function ontabChange1(strTab) { }
 function cmdRecordClick(objRow, strID) {

@@ -545,6 +545,12 @@ SkipList:
             End If
             intOrderBys(n) = objValue
         Next
+        dgHazards.Columns(5).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(1).ToString & ");' title='Click to sort'>No.</a>"), String)
+        dgHazards.Columns(6).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(4).ToString & ");' title='Click to sort'>Description</a>"), String)
+        dgHazards.Columns(7).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(9).ToString & ");' title='Click to sort'>Logged</a>"), String)
+        dgHazards.Columns(8).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(5).ToString & ");' title='Click to sort'>Date of hazard</a>"), String)
+        dgHazards.Columns(9).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(8).ToString & ");' title='Click to sort'>Due</a>"), String)
+        dgHazards.Columns(10).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(3).ToString & ");' title='Click to sort'>Status</a>"), String)
     End Function
 
     Function Incident_Search_By_Page(ByVal strKeywords As String, ByVal intSearchWithin As Integer, _
@@ -652,6 +658,12 @@ SkipList:
             End If
             intOrderBys(n) = objValue
         Next
+        dgIncidents.Columns(5).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(1).ToString & ");' title='Click to sort'>No.</a>"), String)
+        dgIncidents.Columns(6).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(5).ToString & ");' title='Click to sort'>Description</a>"), String)
+        dgIncidents.Columns(7).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(8).ToString & ");' title='Click to sort'>Logged</a>"), String)
+        dgIncidents.Columns(8).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(6).ToString & ");' title='Click to sort'>Date of incident</a>"), String)
+        dgIncidents.Columns(9).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(3).ToString & ");' title='Click to sort'>Due</a>"), String)
+        dgIncidents.Columns(10).HeaderText = CType(oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intOrderBys(4).ToString & ");' title='Click to sort'>Status</a>"), String)
     End Function
 
     Sub CheckHazard(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)

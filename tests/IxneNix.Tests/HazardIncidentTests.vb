@@ -68,6 +68,13 @@ Public Class HazardIncidentTests
     End Sub
 
     <Fact>
+    Public Sub HazardPrintShowsItsRichTextAsMarkup()
+        Dim oSite As Site = Site.SignedOn()
+        Dim intID As Integer = CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", Unique("Trip hazard")}, {"hdnDetails", "<p>Cable across the <b>doorway</b></p>"}})
+        Assert.Contains("<p>Cable across the <b>doorway</b></p>", oSite.GetPage("printhazard.aspx?hazardid=" & intID))
+    End Sub
+
+    <Fact>
     Public Sub HazardEditAuditsOnlyTheChangedFieldsOnTheHazard()
         Dim oSite As Site = Site.SignedOn()
         Dim intID As Integer = CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", Unique("Wet floor")}, {"lstPriority", "3"}, {"lstStatus", "2"}})

@@ -191,6 +191,11 @@ Public Class SignOffSearchTests
         Return Regex.Matches(Decoded(strPage), "ondblclick=""cmdRecordDblClick\(this, '").Count
     End Function
 
+    ' The ids of the result rows, in the order shown
+    Private Shared Function RowIDs(ByVal strPage As String) As Integer()
+        Return (From oMatch As Match In Regex.Matches(Decoded(strPage), "ondblclick=""cmdRecordDblClick\(this, '(\d+)'") Select CInt(oMatch.Groups(1).Value)).ToArray()
+    End Function
+
     <Fact>
     Public Sub KeywordSearchFindsTheHazardAndPages()
         Dim strToken As String = "kw" & Guid.NewGuid().ToString("N").Substring(0, 10)
@@ -219,6 +224,20 @@ Public Class SignOffSearchTests
         oSite.PostBack(New Hashtable From {{"txtDir", "1"}})
         Assert.Matches("id=""lblPageNum"">2<", oSite.LastPage)
         Assert.Equal(1, RowCount(oSite.LastPage))
+    End Sub
+
+    <Fact>
+    Public Sub SearchResultsSortByTheirHeaderBothWays()
+        Dim strToken As String = "kw" & Guid.NewGuid().ToString("N").Substring(0, 10)
+        Dim arrIDs() As Integer = {NewHazard("A " & strToken), NewHazard("C " & strToken), NewHazard("B " & strToken)}
+        Dim oSite As Site = Site.SignedOn()
+        Search(oSite, strToken)
+        ' the Description header sorts descending, then the same header ascending
+        For Each arrOrder() As Integer In {New Integer() {arrIDs(1), arrIDs(2), arrIDs(0)}, New Integer() {arrIDs(0), arrIDs(2), arrIDs(1)}}
+            Dim strSort As String = Regex.Match(Decoded(oSite.LastPage), "javascript:cmdSort\((-?\d+)\);"" title=""Click to sort"">Description<").Groups(1).Value
+            oSite.PostBack(New Hashtable From {{"txtOrderByID", strSort}})
+            Assert.Equal(arrOrder, RowIDs(oSite.LastPage))
+        Next
     End Sub
 
 End Class
