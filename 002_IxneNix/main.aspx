@@ -45,8 +45,8 @@ function buttonMouseover(objButton, strMenu) { }
 <asp:Literal id="Literal2" runat="server" /> <a href="about.aspx" target="_blank">About</a> | <a href="CheckForUpdates.aspx" target="_blank">Updates</a> | <a href="logon1.aspx">Sign off</a>
 <div id="adminMenu" style="display:none">
 <a href="javascript:cmdBrowseTo('recordtypemain.aspx');">Record types</a> | <a href="javascript:cmdBrowseTo('reports_frame.aspx');">Reports</a> |
-<a href="javascript:cmdBrowseTo('articlesmain.aspx');">Articles</a> | <a href="javascript:cmdBrowseTo('hotnewsmain.aspx');">News</a> |
-<a href="javascript:cmdBrowseTo('eventsmain.aspx');">Events</a> | <a href="javascript:cmdBrowseTo('updatetemplatemain.aspx');">Templates</a> |
+<a href="javascript:cmdBrowseTo('modules/helpdesk_kb/articlesmain.aspx');">Articles</a> | <a href="javascript:cmdBrowseTo('modules/hotnews/hotnewsmain.aspx');">News</a> |
+<a href="javascript:cmdBrowseTo('modules/events/eventsmain.aspx');">Events</a> | <a href="javascript:cmdBrowseTo('updatetemplatemain.aspx');">Templates</a> |
 <a href="javascript:cmdBrowseTo('assetmain.aspx');">Assets</a></div>
 </td></tr>
 <tr><td colspan="2">Status:

@@ -11,7 +11,7 @@ function cmdNavigate(strURL) { top.cmdBrowseTo ? top.cmdBrowseTo(strURL) : (top.
 <li><a href="javascript:cmdNavigate('incidents.aspx');">Incidents</a></li>
 <li><a href="javascript:cmdNavigate('search.aspx');">Search</a></li>
 <li><a href="javascript:cmdNavigate('kb_main.aspx');">Knowledge base</a></li>
-<li><a href="javascript:cmdNavigate('IxvadorCalendar.aspx');">Calendar</a></li>
+<li><a href="javascript:cmdNavigate('IxvadorCalendar.aspx?recordtypeid=0');">Calendar</a></li>
 <li><a href="javascript:cmdNavigate('assetmain.aspx');">Assets</a></li>
 <li><a href="javascript:cmdNavigate('reports_frame.aspx');">Reports</a></li>
 </ul>

@@ -45,6 +45,7 @@ Public Class articlesmain
                 blnAdmin = True
             ElseIf IsNumeric(Request.QueryString("queueid")) Then
                 intQueueID = Request.QueryString("queueid")
+                blnUser = True
             End If
         Else
             Response.Redirect("../../denied.aspx")

@@ -47,6 +47,7 @@ Public Class article_list
                 blnAdmin = True
             ElseIf IsNumeric(Request.QueryString("recordtypeid")) Then
                 intQueueID = Request.QueryString("recordtypeid")
+                blnUser = True
             End If
         Else
             Response.Redirect("../../denied.aspx")

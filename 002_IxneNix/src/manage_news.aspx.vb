@@ -84,7 +84,7 @@ Public Class manage_news
                 boolIsAuthorized = True
             End If
         Else
-            Response.Redirect("denied.aspx")
+            Response.Redirect("../../denied.aspx")
         End If
 
         If Not boolIsAuthorized Then Response.Redirect("../../denied.aspx")

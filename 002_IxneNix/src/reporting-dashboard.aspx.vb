@@ -797,6 +797,7 @@ Public Class reporting_dashboard
                 objCustomHTMLTableRowCell.VAlign = "top"
 
                 'Code will have to handle for DBNull situation (Collect NULLS)
+                strCellContents = ""
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intRowLoopCounter - 1)(intColumnLoopCounter - 1)) Then
                     strCellContents = CType(objResultsDataSet.Tables(0).Rows(intRowLoopCounter - 1)(intColumnLoopCounter - 1), String)
                     objCustomHTMLTableRowCell.InnerHtml = strCellContents

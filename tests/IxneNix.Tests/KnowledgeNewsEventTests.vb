@@ -73,6 +73,21 @@ Public Class KnowledgeNewsEventTests
     End Sub
 
     <Fact>
+    Public Sub RecordTypeUserListsTheArticlesOfHisRecordType()
+        Dim strTitle As String = Unique("A")
+        CreateArticle(Site.SignedOn(), strTitle, "x")
+        Dim strUsername As String = Unique("u")
+        Dim oUser As New OHSContacts With {.SiteID = 1, .Username = strUsername, .Password = "pw", .FirstName = "Rita", .Surname = strUsername, _
+            .IsUser = True, .LogonStatus = True, .Status = True}
+        oUser.Set_ContactDetails()
+        Dim oSite As Site = Site.SignedOn(strUsername, "pw")
+        ' the articles frame of record type 1 opens its list, which holds that type's articles only
+        Dim strList As String = Regex.Match(oSite.GetPage("modules/helpdesk_kb/articlesmain.aspx?queueid=1"), "<iframe[^>]*src=""([^""]*)""").Groups(1).Value
+        Assert.Contains(strTitle, oSite.GetPage("modules/helpdesk_kb/" & Net.WebUtility.HtmlDecode(strList)))
+        Assert.DoesNotContain(strTitle, oSite.GetPage("modules/helpdesk_kb/list.aspx?recordtypeid=2"))
+    End Sub
+
+    <Fact>
     Public Sub KbSearchExactPhraseAndCategoriesNarrowTheResults()
         Dim oSite As Site = Site.SignedOn()
         Dim strTitle As String = Unique("K")
@@ -145,6 +160,14 @@ Public Class KnowledgeNewsEventTests
         oSite.GetPage("IxvadorCalendar.aspx?recordtypeid=1")
         oSite.PostBack(New Hashtable From {{"CalendarModule1$txtKeyWords", strTitle}, {"CalendarModule1$chkNewsCat_2", "on"}, {"CalendarModule1$btnSearch", "Search"}})
         Assert.DoesNotContain("cmdViewEvent('" & intID & "')", Net.WebUtility.HtmlDecode(oSite.LastPage))
+    End Sub
+
+    <Fact>
+    Public Sub NavigationBarCalendarShowsTheEventsOfEveryRecordType()
+        Dim oSite As Site = Site.SignedOn()
+        Dim intID As Integer = CreateItem(oSite, "modules/events/manage_events.aspx", Unique("E"), "2")
+        Dim strCalendar As String = Regex.Match(oSite.GetPage("navbar.aspx"), "cmdNavigate\('(IxvadorCalendar[^']*)'\)").Groups(1).Value
+        Assert.Contains("cmdViewEvent(" & intID & ");", oSite.GetPage(strCalendar))
     End Sub
 
     <Fact>

@@ -117,6 +117,14 @@ Public Class ReportRecordTypeTests
     End Sub
 
     <Fact>
+    Public Sub DashboardChartsANullCellAsEmpty()
+        Dim oSite As Site = Site.SignedOn()
+        RunReport(oSite, "<SystemReport><ReportTitle>Chart</ReportTitle><Report><Title>Types</Title><Query>SELECT 'A' AS Name, 4 AS Num UNION ALL SELECT 'B', NULL</Query>" &
+            "<ChartData xcol=""1"" ycol=""2"">true</ChartData></Report></SystemReport>", "2021-01-01", "2021-12-31")
+        Assert.Contains("xValues=A|B&yValues=4|&", Net.WebUtility.HtmlDecode(oSite.LastPage))
+    End Sub
+
+    <Fact>
     Public Sub DashboardDateRangeOffersTheCurrentYear()
         Dim oSite As Site = Site.SignedOn()
         oSite.GetPage("reporting-dashboard.aspx")
