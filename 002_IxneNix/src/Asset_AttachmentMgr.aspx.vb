@@ -40,7 +40,7 @@ Public Class Asset_AttachmentMgr
             hfc = Request.Files
             Dim hpf As System.Web.HttpPostedFile = hfc(0)
             Dim intFileLen As Integer = hpf.ContentLength
-            Dim arrFileObject(intFileLen) As [Byte]
+            Dim arrFileObject(intFileLen - 1) As [Byte]
 
             ' Get File Content
             Dim strFilename As String = hpf.FileName
@@ -67,6 +67,7 @@ Public Class Asset_AttachmentMgr
             Dim strSQL As String
 
             objConnect.ConnectionString = strConnect
+            Try
             objConnect.Open()
 
             intSeqNum = 0
@@ -146,7 +147,10 @@ Public Class Asset_AttachmentMgr
             objDataSet.Tables("test").ImportRow(_objDataRow)
 
             intRowsAffected = objDataAdapter.Update(objDataSet, "test")
-            objConnect.Close()
+            Finally
+                If objDataReader IsNot Nothing Then objDataReader.Close()
+                objConnect.Close()
+            End Try
 
             Page.DataBind()
         End If
