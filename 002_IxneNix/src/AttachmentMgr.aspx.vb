@@ -157,7 +157,7 @@ Public Class AttachmentMgr
         Dim objDataReader As SqlDataReader
         ' The reader is closed as soon as the value is read, before the insert opens its own
         ' connection.
-        objDataReader = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlParameter("@UpdateGUID", strUpdateGUID))
+        objDataReader = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlParameter("@UpdateGUID", IIf(strUpdateGUID = "", DBNull.Value, strUpdateGUID)))
         If (objDataReader.Read AndAlso Not (IsDBNull(objDataReader("MaxSeqNum")))) Then
             intSeqNum = CInt(objDataReader("MaxSeqNum"))
         End If
@@ -244,6 +244,11 @@ Public Class AttachmentMgr
         Dim objSqlParamByKey As SqlParameter()
         Dim bytAttachment() As Byte
 
+        ' An empty upload is not stored, since a size of 0 marks an external store reference
+        If (Request.Files.Item(0).ContentLength = 0) Then
+            Exit Function
+        End If
+
         ' Create instance of date format sub and set region
         Dim DateFormat As DateFormat = New DateFormat
         DateFormat.Region = intRegion
@@ -287,7 +292,7 @@ Public Class AttachmentMgr
 
         ' Test if we have a sequence number for the group of attachments
         Dim objDataReader As SqlDataReader
-        objDataReader = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlParameter("@UpdateGUID", strUpdateGUID))
+        objDataReader = SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL, New SqlParameter("@UpdateGUID", IIf(strUpdateGUID = "", DBNull.Value, strUpdateGUID)))
         If (objDataReader.Read AndAlso Not (IsDBNull(objDataReader("MaxSeqNum")))) Then
             intSeqNum = CInt(objDataReader("MaxSeqNum"))
         End If
