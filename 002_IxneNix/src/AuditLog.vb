@@ -289,8 +289,8 @@ Public Class AuditLog
         ' Anything IsDate rejects, including Nothing or an empty string, is replaced with the
         ' current time. Because of this, PerformedOn always holds a date string.
         If IsDate(strPerformedOn) = False Then
-            ' The time is 12-hour with AM/PM, so 2:05 pm is written as 02:05:00 PM.
-            strPerformedOn = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+            ' The time is 24-hour, so 2:05 pm is written as 14:05:00.
+            strPerformedOn = Format(Now(), "yyyy/MM/dd HH:mm:ss")
         End If
 
         Dim strInsertCols As String = "(ActionCount, ParentID, ParentTypeID, LinkID, SiteID, ActionID, ActionDate, LoggedByID, Description, " _
@@ -311,7 +311,7 @@ Public Class AuditLog
             New SqlParameter("@LinkID", intLinkID), _
             New SqlParameter("@SiteID", intSiteID), _
             New SqlParameter("@ActionID", intActionID), _
-            New SqlParameter("@ActionDate", Format(Now(), "yyyy/MM/dd hh:mm:ss tt")), _
+            New SqlParameter("@ActionDate", Format(Now(), "yyyy/MM/dd HH:mm:ss")), _
             New SqlParameter("@LoggedByID", intLoggedByID), _
             New SqlParameter("@Description", "" & strActionDesc), _
             New SqlParameter("@MailFrom", "" & strMailFrom), _

@@ -277,22 +277,21 @@ Public Class EventDetails
             Dim strValues As String
 
             ' DateEntered and LastUpdated both get the current local time, formatted with a
-            ' 12-hour clock and an AM/PM marker: 14:05:09 renders as 02:05:09 PM. Without tt,
-            ' afternoon hours would be indistinguishable from morning ones.
-            strValues = "('" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', "
+            ' 24-hour clock: 14:05:09 renders as 14:05:09.
+            strValues = "('" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', "
 
             ' Only the date part is compared, so any time on 0001-01-01, the default Date value,
             ' is stored as NULL.
             If Format(datEventStartDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datEventStartDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datEventStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             If Format(datEventEndDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datEventEndDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datEventEndDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Title and item are sent as parameters. The IDs and the publish flag go into the text
@@ -320,20 +319,20 @@ Public Class EventDetails
             rdrEvent.Close()
         Else
             ' The update leaves DateEntered as it was and sets LastUpdated to the current time, in
-            ' the same 12-hour format as the insert.
+            ' the same 24-hour format as the insert.
             strSQL = "UPDATE tbl_Events Set EventTitle = @EventTitle, RecordTypeID = " & intRecordTypeID.ToString() & ", CategoryID = " & intCategoryID.ToString() & ", EventItem = " & _
-                "@EventItem, LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                "@EventItem, LastUpdated = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', "
 
             If Format(datEventStartDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "EventStartDate = NULL, "
             Else
-                strSQL = strSQL & "EventStartDate = '" & Format(datEventStartDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "EventStartDate = '" & Format(datEventStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             If Format(datEventEndDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "EventEndDate = NULL, "
             Else
-                strSQL = strSQL & "EventEndDate = '" & Format(datEventEndDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "EventEndDate = '" & Format(datEventEndDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             If blnEventPublish Then

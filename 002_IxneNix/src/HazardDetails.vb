@@ -632,7 +632,7 @@ Public Class HazardDetails
         intNumOfRecs = 0
         strSQL = "INSERT INTO tbl_HazardSignOff" & _
         " (HazardID, SiteID, ContactSlotID, SignOffUserID, SignOffDate, SignOff, Comments, SysReplication) VALUES (" & _intHazardID.ToString & ", " & _intSiteID.ToString & ", " & intContactSlotID.ToString() & ", " & intSignOffUserID.ToString & ", '" & _
-        Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', 1, '" & Replace(strComments, "'", "''") & "', " & intSysReplication.ToString() & ")"
+        Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', 1, '" & Replace(strComments, "'", "''") & "', " & intSysReplication.ToString() & ")"
         intNumOfRecs = intNumOfRecs + SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL)
         If intNumOfRecs = 1 Then
             If SetSignOff(intSignOffUserID) Then
@@ -672,42 +672,42 @@ Public Class HazardDetails
         drHazardDetails = Nothing
         If blnNewHazard Then
             strItems = "(HazardID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, ReferenceNum, Description, Details, Suggestion, Notes, HazardDate, ReportedDate, HazardTypeID, ReportedBy, ReportedByID, ReceivedByID, LocationID, StatusID, PriorityID, DueDate, OwnerID, HazardLocked)"
-            strValues = "(" & _intHazardID.ToString & ", " & _intSiteID.ToString & ", " & intSysReplication.ToString & ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", '" & Replace(_strReferenceNum, "'", "''") & "', '" & Replace(_strDescription, "'", "''") & "', '" & Replace(_strDetails, "'", "''") & "', '" & Replace(_strSuggestion, "'", "''") & "', '" & Replace(_strNotes, "'", "''") & "', "
+            strValues = "(" & _intHazardID.ToString & ", " & _intSiteID.ToString & ", " & intSysReplication.ToString & ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", '" & Replace(_strReferenceNum, "'", "''") & "', '" & Replace(_strDescription, "'", "''") & "', '" & Replace(_strDetails, "'", "''") & "', '" & Replace(_strSuggestion, "'", "''") & "', '" & Replace(_strNotes, "'", "''") & "', "
             If Format(_datHazardDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(_datHazardDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(_datHazardDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             If Format(_datReportedDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(_datReportedDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(_datReportedDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             strValues = strValues & _intHazardTypeID.ToString & ", '" & Replace(_strReportedBy, "'", "''") & "', " & _intReportedByID.ToString & ", " & _intReceivedByID.ToString & ", " & _intLocationID.ToString & ", " & _intStatusID.ToString & ", " & _intPriorityID.ToString & ", "
             If Format(_datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(_datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(_datDueDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             strValues = strValues & _intOwnerID.ToString & ", 0)"
 
             strSQL = "INSERT INTO tbl_Hazards " & strItems & " VALUES " & strValues
         Else
-            strSQL = "UPDATE tbl_Hazards Set SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', UpdatedByID = " & _intUpdatedByID.ToString & ", ReferenceNum = '" & Replace(_strReferenceNum, "'", "''") & "', Description = '" & Replace(_strDescription, "'", "''") & "', Details = '" & Replace(_strDetails, "'", "''") & "', Suggestion = '" & Replace(_strSuggestion, "'", "''") & "', Notes = '" & Replace(_strNotes, "'", "''") & "', "
+            strSQL = "UPDATE tbl_Hazards Set SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', UpdatedByID = " & _intUpdatedByID.ToString & ", ReferenceNum = '" & Replace(_strReferenceNum, "'", "''") & "', Description = '" & Replace(_strDescription, "'", "''") & "', Details = '" & Replace(_strDetails, "'", "''") & "', Suggestion = '" & Replace(_strSuggestion, "'", "''") & "', Notes = '" & Replace(_strNotes, "'", "''") & "', "
             If Format(_datHazardDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "HazardDate = NULL, "
             Else
-                strSQL = strSQL & "HazardDate = '" & Format(_datHazardDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "HazardDate = '" & Format(_datHazardDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             If Format(_datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "DueDate = NULL, "
             Else
-                strSQL = strSQL & "DueDate = '" & Format(_datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "DueDate = '" & Format(_datDueDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             If Format(_datReportedDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "ReportedDate = NULL, "
             Else
-                strSQL = strSQL & "ReportedDate = '" & Format(_datReportedDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "ReportedDate = '" & Format(_datReportedDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             strSQL = strSQL & "HazardTypeID = " & _intHazardTypeID.ToString & ", ReportedBy = '" & Replace(_strReportedBy, "'", "''") & "', ReportedByID = " & _intReportedByID.ToString & ", ReceivedByID = " & _intReceivedByID.ToString & ", LocationID = " & _intLocationID.ToString & ", StatusID = " & _intStatusID.ToString & ", PriorityID = " & _intPriorityID.ToString & ", OwnerID = " & _intOwnerID.ToString & ", HazardLocked = 0 WHERE HazardID = " & _intHazardID.ToString
         End If

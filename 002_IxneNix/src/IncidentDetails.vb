@@ -864,7 +864,7 @@ Public Class IncidentDetails
                         _intSiteID.ToString & ", " & _
                         intContactSlotID.ToString & ", " & _
                         intSignOffUserID.ToString & ", " & _
-                        "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                        "'" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & _
                         "1, " & _
                         "'" & Replace(strComments, "'", "''") & "', " & _
                         intSysReplication.ToString & _
@@ -936,14 +936,14 @@ Public Class IncidentDetails
             strFields = "(IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, ReferenceNum, Description, Details, Location, Witness, IncidentDate, ReportedDate, ReportedBy, ReportedByID, ReceivedByID, Outcome1, Outcome2, Outcome3, Outcome4, Outcome5, Notifiable, ConsequenceID, StatusID, PriorityID, DueDate, OwnerID, IncidentLocked)"
 
             ' Date.MinValue, which is what a Date holds when never set or never loaded, is stored
-            ' as NULL. Other dates are written with a 12-hour clock and an AM/PM marker, so
-            ' afternoon times keep their hour.
+            ' as NULL. Other dates are written with a 24-hour clock, so afternoon times keep
+            ' their hour.
             strSQLValues = "(" & _
                            _intIncidentID.ToString & ", " & _
                            _intSiteID.ToString & ", " & _
                            intSysReplication.ToString & ", " & _
-                            "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
-                            "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                            "'" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & _
+                            "'" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & _
                            _intLoggedByID.ToString & ", " & _
                            _intUpdatedByID.ToString & ", " & _
                            "'" & Replace(_strReferenceNum, "'", "''") & "', " & _
@@ -951,8 +951,8 @@ Public Class IncidentDetails
                            "'" & Replace(_strDetails, "'", "''") & "', " & _
                            "'" & Replace(_strLocation, "'", "''") & "', " & _
                            "'" & Replace(_strWitness, "'", "''") & "', " & _
-                           IIf(Format(_datIncidentDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datIncidentDate, "yyyy/MM/dd hh:mm:ss tt") & "', ") & _
-                           IIf(Format(_datReportedDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datReportedDate, "yyyy/MM/dd hh:mm:ss tt") & "', ") & _
+                           IIf(Format(_datIncidentDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datIncidentDate, "yyyy/MM/dd HH:mm:ss") & "', ") & _
+                           IIf(Format(_datReportedDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datReportedDate, "yyyy/MM/dd HH:mm:ss") & "', ") & _
                            "'" & Replace(_strReportedBy, "'", "''") & "', " & _
                            _intReportedByID.ToString & ", " & _
                            _intReceivedByID.ToString & ", " & _
@@ -965,7 +965,7 @@ Public Class IncidentDetails
                            _intConsequenceID.ToString & ", " & _
                            _intStatusID.ToString & ", " & _
                            _intPriorityID.ToString & ", " & _
-                           IIf(Format(_datDueDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', ") & _
+                           IIf(Format(_datDueDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datDueDate, "yyyy/MM/dd HH:mm:ss") & "', ") & _
                            _intOwnerID.ToString & ", " & _
                            "0)"
 
@@ -978,7 +978,7 @@ Public Class IncidentDetails
             ' and NULL dates. Every save also sets IncidentLocked back to 0.
             strSQLString = "UPDATE tbl_Incidents Set " & _
                            "SysReplication = " & intSysReplication.ToString & ", " & _
-                           "LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                           "LastUpdated = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & _
                            "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                            "ReferenceNum = '" & Replace(_strReferenceNum, "'", "''") & "', " & _
                            "Description = '" & Replace(_strDescription, "'", "''") & "', " & _
@@ -993,7 +993,7 @@ Public Class IncidentDetails
 
             Else
 
-                strSQLString = strSQLString & "IncidentDate = '" & Format(_datIncidentDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQLString = strSQLString & "IncidentDate = '" & Format(_datIncidentDate, "yyyy/MM/dd HH:mm:ss") & "', "
 
             End If
             If Format(_datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
@@ -1002,7 +1002,7 @@ Public Class IncidentDetails
 
             Else
 
-                strSQLString = strSQLString & "DueDate = '" & Format(_datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQLString = strSQLString & "DueDate = '" & Format(_datDueDate, "yyyy/MM/dd HH:mm:ss") & "', "
 
             End If
             If Format(_datReportedDate, "yyyy-MM-dd") = "0001-01-01" Then
@@ -1011,7 +1011,7 @@ Public Class IncidentDetails
 
             Else
 
-                strSQLString = strSQLString & "ReportedDate = '" & Format(_datReportedDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQLString = strSQLString & "ReportedDate = '" & Format(_datReportedDate, "yyyy/MM/dd HH:mm:ss") & "', "
 
             End If
 
@@ -1056,7 +1056,7 @@ Public Class IncidentDetails
                                _intIncidentID.ToString & ", " & _
                                _intSiteID.ToString & ", " & _
                                intSysReplication.ToString & ", " & _
-                               IIf(Format(_datInvestigationDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datInvestigationDate, "yyyy/MM/dd hh:mm:ss tt") & "', ") & _
+                               IIf(Format(_datInvestigationDate, "yyyy-MM-dd") = "0001-01-01", "NULL, ", "'" & Format(_datInvestigationDate, "yyyy/MM/dd HH:mm:ss") & "', ") & _
                                _intPrimaryInvestigatorID.ToString & ", '" & _
                                     Replace(_strPrimaryInvestigator, "'", "''") & "', " & _
                                     _intSecondaryInvestigatorID1.ToString & ", '" & _
@@ -1098,7 +1098,7 @@ Public Class IncidentDetails
 
                 Else
 
-                    strSQLString = strSQLString & "InvestigationDate = '" & Format(_datInvestigationDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                    strSQLString = strSQLString & "InvestigationDate = '" & Format(_datInvestigationDate, "yyyy/MM/dd HH:mm:ss") & "', "
 
                 End If
 

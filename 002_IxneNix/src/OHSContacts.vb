@@ -999,8 +999,8 @@ Public Class OHSContacts
             "SysReplication )"
 
             strValues = "(" & intID.ToString & ", " & intSiteID.ToString & ", " & intCID.ToString & _
-            ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & _
-            "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & _
+            ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & _
+            "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & _
             "', '" & Replace(strUsername, "'", "''") & _
             "', '" & Replace(strPassword, "'", "''") & _
             "', '" & Replace(strTitle, "'", "''") & _

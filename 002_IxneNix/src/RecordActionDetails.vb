@@ -922,9 +922,8 @@ Public Class RecordActionDetails
             ' later value into the wrong column. Text values are wrapped in single quotes with
             ' each embedded quote doubled, so it's becomes 'it''s' and the quote does not end the
             ' SQL literal early. DateEntered and LastUpdated both receive the current local time,
-            ' formatted on a 12-hour clock with an AM/PM designator. For example, five past two in
-            ' the afternoon becomes 02:05:00 PM, so hh must stay paired with tt or afternoon times
-            ' would read as morning.
+            ' formatted on a 24-hour clock. For example, five past two in the afternoon becomes
+            ' 14:05:00.
             Dim strCommaSeperatedValues As String
 
             ' Build Comma Seperated Insert SQL Statement
@@ -950,8 +949,8 @@ Public Class RecordActionDetails
                                     Replace(strNotes, "'", "''") & "', " & _
                                     intActionStatusID.ToString() & ", " & _
                                     intPercentComplete.ToString() & ", '" & _
-                                    Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & _
-                                    Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', "
+                                    Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & _
+                                    Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', "
 
             ' Handle "0" Dates
             If Format(datDateStarted, "yyyy-MM-dd") = "0001-01-01" Then
@@ -961,21 +960,21 @@ Public Class RecordActionDetails
                 ' match to hold.
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datDateStarted, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datDateStarted, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Handle "0" Dates
             If Format(datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datDueDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Handle "0" Dates
             If Format(datDateCompleted, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datDateCompleted, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datDateCompleted, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             strCommaSeperatedValues &= intRiskID.ToString & ", "
@@ -1012,7 +1011,7 @@ Public Class RecordActionDetails
             ' Build the Update SQL
             strSQL = "UPDATE tbl_Actions " & _
                  "Set SysReplication = " & intSysReplication.ToString() & ", " & _
-                 "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                 "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                  "ActionTitle = '" & Replace(strActionTitle, "'", "''") & "', " & _
                  "ActionDescription = '" & Replace(strActionDescription, "'", "''") & "', " & _
                  "ActionTypeID = " & intActionTypeID.ToString() & ", " & _
@@ -1032,7 +1031,7 @@ Public Class RecordActionDetails
                 ' object clears the column in the database on the next save.
                 strSQL &= "DateStarted = NULL, "
             Else
-                strSQL &= "DateStarted = '" & Format(datDateStarted, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "DateStarted = '" & Format(datDateStarted, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Update DueDate
@@ -1040,7 +1039,7 @@ Public Class RecordActionDetails
             If Format(datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "DueDate = NULL, "
             Else
-                strSQL &= "DueDate = '" & Format(datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "DueDate = '" & Format(datDueDate, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Update DateCompleted
@@ -1048,7 +1047,7 @@ Public Class RecordActionDetails
             If Format(datDateCompleted, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "DateCompleted = NULL, "
             Else
-                strSQL &= "DateCompleted = '" & Format(datDateCompleted, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "DateCompleted = '" & Format(datDateCompleted, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Handle Action Check boolean
@@ -1282,7 +1281,7 @@ Public Class RecordActionDetails
                 ' round trip.
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datTrigger1, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datTrigger1, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Build the First set of Comma Seperated Values
@@ -1294,7 +1293,7 @@ Public Class RecordActionDetails
             If Format(datTrigger2, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datTrigger2, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datTrigger2, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Build Second set of Comma Seperated Values
@@ -1306,7 +1305,7 @@ Public Class RecordActionDetails
             If Format(datTrigger3, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datTrigger3, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datTrigger3, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Build Third set of Comma Seperated Values
@@ -1318,7 +1317,7 @@ Public Class RecordActionDetails
             If Format(datTrigger4, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datTrigger4, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datTrigger4, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Build Fourth set of Comma Seperated Values
@@ -1330,7 +1329,7 @@ Public Class RecordActionDetails
             If Format(datTrigger5, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommaSeperatedValues &= "NULL, "
             Else
-                strCommaSeperatedValues &= "'" & Format(datTrigger5, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommaSeperatedValues &= "'" & Format(datTrigger5, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Build Fifth set of Comma Seperated Values
@@ -1354,7 +1353,7 @@ Public Class RecordActionDetails
             If Format(datTrigger1, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "Trigger1 = NULL, "
             Else
-                strSQL &= "Trigger1 = '" & Format(datTrigger1, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "Trigger1 = '" & Format(datTrigger1, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
 
             ' Finish the Update SQL
@@ -1366,7 +1365,7 @@ Public Class RecordActionDetails
             If Format(datTrigger2, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "Trigger2 = NULL, "
             Else
-                strSQL &= "Trigger2 = '" & Format(datTrigger2, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "Trigger2 = '" & Format(datTrigger2, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             ' Finish the Update SQL
             strSQL &= "Recipients2 = '" & Replace(strRecipients2, "'", "''") & "', " & _
@@ -1378,7 +1377,7 @@ Public Class RecordActionDetails
             If Format(datTrigger3, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "Trigger3 = NULL, "
             Else
-                strSQL &= "Trigger3 = '" & Format(datTrigger3, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "Trigger3 = '" & Format(datTrigger3, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             ' Finish the Update SQL
             strSQL &= "Recipients3 = '" & Replace(strRecipients3, "'", "''") & "', " & _
@@ -1390,7 +1389,7 @@ Public Class RecordActionDetails
             If Format(datTrigger4, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "Trigger4 = NULL, "
             Else
-                strSQL &= "Trigger4 = '" & Format(datTrigger4, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "Trigger4 = '" & Format(datTrigger4, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             ' Finish the Update SQL
             strSQL &= "Recipients4 = '" & Replace(strRecipients4, "'", "''") & "', " & _
@@ -1402,7 +1401,7 @@ Public Class RecordActionDetails
             If Format(datTrigger5, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL &= "Trigger5 = NULL, "
             Else
-                strSQL &= "Trigger5 = '" & Format(datTrigger5, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL &= "Trigger5 = '" & Format(datTrigger5, "yyyy/MM/dd HH:mm:ss") & "', "
             End If
             ' Finish the Update SQL
             strSQL &= "Recipients5 = '" & Replace(strRecipients5, "'", "''") & "', " & _

@@ -594,11 +594,10 @@ Public Class manage_hazard
             lblLoggedBy.Text = oHazardDetails1.LoggedBy
         End If
         If blnNewHazard Then
-            ' hh is a 12-hour clock, so tt is needed to tell morning from afternoon; for example,
-            ' 14:05:09 is written as 02:05:09 PM.
-            hdnRecordLogDate.Value = Format(Now(), "yyyy-MM-dd hh:mm:ss tt")
+            ' HH is a 24-hour clock; for example, 14:05:09 is written as 14:05:09.
+            hdnRecordLogDate.Value = Format(Now(), "yyyy-MM-dd HH:mm:ss")
         Else
-            hdnRecordLogDate.Value = Format(oHazardDetails1.DateEntered, "yyyy-MM-dd hh:mm:ss tt")
+            hdnRecordLogDate.Value = Format(oHazardDetails1.DateEntered, "yyyy-MM-dd HH:mm:ss")
         End If
         'Page 1 (Details)
         txtDescription.Text = oHazardDetails1.Description

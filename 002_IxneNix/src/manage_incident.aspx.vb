@@ -742,9 +742,9 @@ Public Class manage_incident
 
         'If this is a new record, we need to update the record created date such that it has a true date registered prior to posting the data collected
         If blnNewIncident Then
-            hdnRecordLogDate.Value = Format(Now, "yyyy-MM-dd hh:mm:ss tt")
+            hdnRecordLogDate.Value = Format(Now, "yyyy-MM-dd HH:mm:ss")
         Else 'else just update the record created date incase a user has changed his system date since the date was last recorded on the form...
-            hdnRecordLogDate.Value = Format(oIncidentDetails1.DateEntered, "yyyy-MM-dd hh:mm:ss tt")
+            hdnRecordLogDate.Value = Format(oIncidentDetails1.DateEntered, "yyyy-MM-dd HH:mm:ss")
         End If
 
         'Description

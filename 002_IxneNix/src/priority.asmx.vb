@@ -311,7 +311,7 @@ Public Class PriorityService
 						Loop Until bDone = True
 					End If
 
-					strDueDate = Format(dNewDate, "yyyy-MM-dd hh:mm:ss tt")
+					strDueDate = Format(dNewDate, "yyyy-MM-dd HH:mm:ss")
 				End If   ' ABSOLUTE DUE DATES
 				
 				' The string is reformatted for the configured Region only when IsDate accepts it.
