@@ -206,19 +206,19 @@ Public Class IncidentTypeEnvironmentalDamage
     ' object.
     If blnNewRecord Then
       strFields = "(IncidentTypeID, IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, Notes)"
-      ' hh is a 12-hour clock, so only tt keeps 02:05 AM and 02:05 PM apart; 14:05:00 is written
-      ' as 02:05:00 PM. The time comes from this machine's clock, not the database server's. Now()
+      ' HH is a 24-hour clock, so 14:05:00 is written as 14:05:00 with no day-half designator.
+      ' The time comes from this machine's clock, not the database server's. Now()
       ' is read twice, so DateEntered and LastUpdated can differ if a second boundary falls
       ' between the reads.
       strValues = "(" & _intIncidentTypeID.ToString & ", " & _intIncidentID.ToString & ", " & _intSiteID.ToString & ", " & intSysReplication.ToString & _
-                  ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                  ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                   _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & _
                   ", @Notes )"
       strSQL = "INSERT INTO tbl_IncidentType_EnvironmentalDamage " & strFields & " VALUES " & strValues
     Else
       strSQL = "UPDATE tbl_IncidentType_EnvironmentalDamage Set " & _
                "SysReplication = " & intSysReplication.ToString & ", " & _
-               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                "Notes = @Notes " & _
                "WHERE IncidentTypeID = " & _intIncidentTypeID.ToString & " AND IncidentID = " & _intIncidentID.ToString
@@ -440,14 +440,14 @@ Public Class IncidentTypeEquipmentDamage
     If blnNewRecord Then
       strFields = "(IncidentTypeID, IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, Notes)"
       strValues = "(" & _intIncidentTypeID.ToString & ", " & _intIncidentID.ToString & ", " & _intSiteID.ToString & ", " & intSysReplication.ToString & _
-                  ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                  ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                   _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & _
                   ", @Notes )"
       strSQL = "INSERT INTO tbl_IncidentType_EquipmentDamage " & strFields & " VALUES " & strValues
     Else
       strSQL = "UPDATE tbl_IncidentType_EquipmentDamage Set " & _
                "SysReplication = " & intSysReplication.ToString & ", " & _
-               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                "Notes = @Notes " & _
                "WHERE IncidentTypeID = " & _intIncidentTypeID.ToString & " AND IncidentID = " & _intIncidentID.ToString
@@ -744,10 +744,10 @@ Public Class IncidentTypeInjuryIllness
     ' the insert writes SiteID, DateEntered and LoggedByID.
     If blnNewRecord Then
       strFields = "(IncidentTypeID, IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, MedicalAttentionID, NatureOfInjuryDiseaseID, BodilyLocationID, AgencyOfInjuryDiseaseID, MechanismOfInjuryDiseaseID, Notes, AdditionalNotes)"
-      ' The timestamp uses the same 12-hour format with tt as the other classes. Now() is read
+      ' The timestamp uses the same 24-hour format as the other classes. Now() is read
       ' twice, so DateEntered and LastUpdated can differ by a second.
       strValues = "(" & _intIncidentTypeID.ToString & ", " & _intIncidentID.ToString & ", " & _intSiteID.ToString & ", " & intSysReplication.ToString & _
-                  ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                  ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                   _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & _
                   ", " & _intMedicalAttentionID.ToString & ", " & _intNatureOfInjuryDiseaseID.ToString & ", " & _
                   _intBodilyLocationID.ToString & ", " & _intAgencyOfInjuryDiseaseID.ToString & ", " & _
@@ -759,7 +759,7 @@ Public Class IncidentTypeInjuryIllness
       ' or any ID left at 0 replaces the stored value.
       strSQL = "UPDATE tbl_IncidentType_InjuryIllness Set " & _
                "SysReplication = " & intSysReplication.ToString & ", " & _
-               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+               "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                "MedicalAttentionID = " & _intMedicalAttentionID.ToString & ", " & _
                "NatureOfInjuryDiseaseID = " & _intNatureOfInjuryDiseaseID.ToString & ", " & _
