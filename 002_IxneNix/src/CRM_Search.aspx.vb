@@ -175,15 +175,15 @@ Public Class CRM_Search
             Dim intRec As Integer
 
             ' A missing or non-numeric mode or rec falls back to 0.
-            If IsNumeric(Request.QueryString("mode")) = True Then
+            If IsNumeric(Request.QueryString("mode")) = True AndAlso CDbl(Request.QueryString("mode")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("mode")) <= Integer.MaxValue Then
                 intMode = CInt(Request.QueryString("mode"))
             Else
                 intMode = 0
             End If
 
-            If IsNumeric(Request.QueryString("rec")) = True Then
+            If IsNumeric(Request.QueryString("rec")) = True AndAlso CDbl(Request.QueryString("rec")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("rec")) <= Integer.MaxValue Then
                 ' IsNumeric also accepts decimals and large values. CInt rounds "2.5" to 2 and
-                ' "3.5" to 4, and a value beyond Integer range throws.
+                ' "3.5" to 4, and a value beyond Integer range falls back to 0.
                 intRec = CInt(Request.QueryString("rec"))
             Else
                 intRec = 0
@@ -231,15 +231,14 @@ Public Class CRM_Search
 
                 For Each oChildNode In oChildNodeList
 
-                    ' Every child node counts, including ones not named CheckBox. Past row 12 the
-                    ' array index fails, and the Catch ends reading with the settings gathered so
-                    ' far.
+                    ' Every child node counts, including ones not named CheckBox.
                     intCounter = intCounter + 1
 
                     strControlLabel = ""
+                    attributeID = 0
 
                     ' The name compare is case-sensitive. Other nodes get no status and are never
-                    ' ticked, though they still take a row.
+                    ' ticked.
                     If 0 = String.Compare(oChildNode.Name, "CheckBox") Then
                         strCheckBoxTextStatus = oChildNode.InnerText
                     Else
@@ -248,6 +247,7 @@ Public Class CRM_Search
 
                     attributeList = oChildNode.Attributes
 
+                    If Not attributeList Is Nothing Then
                     For Each attribute In attributeList
                         If 0 = String.Compare(attribute.Name, "id") Then
                             If IsNumeric(attribute.InnerXml.ToString()) Then
@@ -268,12 +268,11 @@ Public Class CRM_Search
                             If (UCase(strCheckBoxTextStatus) = "TRUE") Then
                                 Me.blnSearchAreaStatus(attributeID) = True
                             End If
-                            ' The label row is the child's running position across all CheckBoxes
-                            ' elements, not its id, while the tick is set by id. A node whose id
-                            ' falls outside 1 to 9 still uses up a position.
-                            strSearchAreas(intCounter, 1) = strControlLabel
+                            ' The label row is the child's id, the same as the tick.
+                            strSearchAreas(attributeID, 1) = strControlLabel
                         End If
                     Next
+                    End If
 
                 Next
 
