@@ -48,7 +48,7 @@ Public MustInherit Class CalendarModule
     Dim intApplicationID As Integer
     Dim strSQL As String
     Dim intRecordTypeID As Integer = 0
-    Dim strQueueIDList As String = ""
+    Dim strQueueIDList As String = "1, 2"
     Dim oSecurityCheck As New SecurityCheck()
     Protected WithEvents hdnMonth As System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnYear As System.Web.UI.HtmlControls.HtmlInputHidden
@@ -859,7 +859,7 @@ Public MustInherit Class CalendarModule
         For i = 0 To Request.Form.Count - 1
             strFormSortValue = Request.Form.Keys(i)
             If InStr(strFormSortValue, "hdnCSortVal") <> 0 Then
-                strHiddenField = strFormSortValue
+                strHiddenField = Me.FindControl("hdnCSortVal").UniqueID
                 Exit For
             End If
         Next
@@ -926,7 +926,7 @@ Public MustInherit Class CalendarModule
         If Not IsNumeric(txtPageNum.Value) Then
             txtPageNum.Value = 1
         Else
-            If CInt(txtPageNum.Value) < 0 Then
+            If CInt(txtPageNum.Value) < 1 Then
                 txtPageNum.Value = 1
             ElseIf IsNumeric(lblNumPages.Text) Then
                 If CInt(txtPageNum.Value) > CInt(lblNumPages.Text) Then
