@@ -88,8 +88,8 @@ Public Class DateFormat
                 strTest = strParts(3) & "-" & strParts(1) & "-" & strParts(2)
             Case 2      '   UK   d/m/y
                 strTest = strParts(3) & "-" & strParts(2) & "-" & strParts(1)
-            Case Else   '   d/m/y
-                strTest = strParts(3) & "-" & strParts(2) & "-" & strParts(1)
+            Case Else   '   m/d/y
+                strTest = strParts(3) & "-" & strParts(1) & "-" & strParts(2)
         End Select
 
         strContinued = Trim(strTest & strAdd)
