@@ -56,10 +56,10 @@ Public Class CRM_Search_Panel2 : Inherits System.Web.UI.Page
 
 		If Not Page.IsPostBack Then
 
-			' A missing or non-numeric value leaves 0, which hides every add button. A numeric
-			' value outside Integer range makes CInt throw.
-			If IsNumeric(Request.QueryString("mode")) Then intMode = CInt(Request.QueryString("mode"))
-			If IsNumeric(Request.QueryString("rec")) Then intRec = CInt(Request.QueryString("rec"))
+			' A missing or non-numeric value, or one outside Integer range, leaves 0, which hides
+			' every add button.
+			If IsNumeric(Request.QueryString("mode")) AndAlso CDbl(Request.QueryString("mode")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("mode")) <= Integer.MaxValue Then intMode = CInt(Request.QueryString("mode"))
+			If IsNumeric(Request.QueryString("rec")) AndAlso CDbl(Request.QueryString("rec")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("rec")) <= Integer.MaxValue Then intRec = CInt(Request.QueryString("rec"))
 
 			pnlContact1.Visible = False
 			' A missing or non-numeric contactid becomes 0, and no contact is loaded for it.

@@ -62,12 +62,12 @@ Public Class CRM_Search_Panel1
                 strAlpha = "A"
             End If
             txtHeader.Text = "&nbsp;Contact - " & Server.HtmlEncode(strAlpha)
-            If IsNumeric(Request.QueryString("mode")) Then
+            If IsNumeric(Request.QueryString("mode")) AndAlso CDbl(Request.QueryString("mode")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("mode")) <= Integer.MaxValue Then
                 intMode = Request.QueryString("mode")
             Else
                 intMode = 0
             End If
-            If IsNumeric(Request.QueryString("rec")) Then
+            If IsNumeric(Request.QueryString("rec")) AndAlso CDbl(Request.QueryString("rec")) >= Integer.MinValue AndAlso CDbl(Request.QueryString("rec")) <= Integer.MaxValue Then
                 intRec = Request.QueryString("rec")
             Else
                 intRec = 0
@@ -78,12 +78,12 @@ Public Class CRM_Search_Panel1
             Show_Contacts(strAlpha, "")
         Else
             txtHeader.Text = "&nbsp;Contact - Search"
-            If IsNumeric(Request.Form("txtFRM2Mode")) Then
+            If IsNumeric(Request.Form("txtFRM2Mode")) AndAlso CDbl(Request.Form("txtFRM2Mode")) >= Integer.MinValue AndAlso CDbl(Request.Form("txtFRM2Mode")) <= Integer.MaxValue Then
                 intMode = Request.Form("txtFRM2Mode")
             Else
                 intMode = 0
             End If
-            If IsNumeric(Request.Form("txtFRM2Rec")) Then
+            If IsNumeric(Request.Form("txtFRM2Rec")) AndAlso CDbl(Request.Form("txtFRM2Rec")) >= Integer.MinValue AndAlso CDbl(Request.Form("txtFRM2Rec")) <= Integer.MaxValue Then
                 intRec = Request.Form("txtFRM2Rec")
             Else
                 intRec = 0
@@ -112,8 +112,8 @@ Public Class CRM_Search_Panel1
         Dim x As Integer
         Dim intXMax As Integer
         Dim intYMax As Integer
-        ' 1=All
-        ' 2=Any
+        ' 1=Any words
+        ' 2=Exact phrase
         Dim blnAll As Boolean
 
 
@@ -134,7 +134,11 @@ Public Class CRM_Search_Panel1
             ReDim tmpKeyWords(0)
             tmpKeyWords(0) = strKeyWords
         End If
-        tmpSearchAreas = Split(strReqSearchAreas, ",")
+        If Trim(strReqSearchAreas & "") = "" Then
+            tmpSearchAreas = New String() {}
+        Else
+            tmpSearchAreas = Split(strReqSearchAreas, ",")
+        End If
         intYMax = UBound(tmpSearchAreas)
         strFilter = ""
         For y = 0 To intYMax
