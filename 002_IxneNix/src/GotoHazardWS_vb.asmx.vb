@@ -116,7 +116,7 @@ Public Class GotoHazard
                                         & "</fmode><hazardlocked>" _
                                         & intHazardLocked.ToString _
                                         & "</hazardlocked><lockedby>" _
-                                        & strLockedBy _
+                                        & System.Security.SecurityElement.Escape(strLockedBy) _
                                         & "</lockedby><sysmessage>" _
                                         & strSysMessage _
                                         & "</sysmessage></hazarddata></checkhazard>"
