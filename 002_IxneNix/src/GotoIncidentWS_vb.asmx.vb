@@ -115,7 +115,7 @@ Public Class GotoIncident
                             & "</fmode><incidentlocked>" _
                             & intIncidentLocked.ToString _
                             & "</incidentlocked><lockedby>" _
-                            & strLockedBy _
+                            & System.Security.SecurityElement.Escape(strLockedBy) _
                             & "</lockedby><sysmessage>" _
                             & strSysMessage _
                             & "</sysmessage></incidentdata></checkincident>"
