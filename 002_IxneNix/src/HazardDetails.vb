@@ -750,11 +750,11 @@ Public Class HazardDetails
                 strValues = "(" & _intHazardID.ToString & ", " & _intSiteID.ToString & ", "
                 strValues = strValues & "@RecNum, " & intSysReplication.ToString & ")"
                 strSQL = "INSERT INTO tbl_HazardACL " & strItems & " VALUES " & strValues
-                intNumOfRecs = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL, New SqlParameter("@RecNum", objRecips.GetValue(i)))
+                intNumOfRecs = intNumOfRecs + SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL, New SqlParameter("@RecNum", objRecips.GetValue(i)))
             Next
         End If
 
-        If intNumOfRecs > 3 Then
+        If intNumOfRecs >= 3 Then
             SetHazardDetails = True
         End If
     End Function

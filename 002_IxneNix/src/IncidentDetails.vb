@@ -1187,10 +1187,9 @@ Public Class IncidentDetails
         End If
 
         ' The tally is the incident row (1), the investigation row (1), the access rows deleted
-        ' and the access rows inserted. A new incident with one ACL entry gives 1 + 1 + 0 + 1 = 3
-        ' and returns False. Two entries give 4 and return True. Re-saving an incident whose two
-        ' entries are kept gives 1 + 1 + 2 + 2 = 6.
-        If intRowsAffected > 3 Then  'There are at least 3 operations per incident
+        ' and the access rows inserted. A new incident with one ACL entry gives 1 + 1 + 0 + 1 = 3.
+        ' Re-saving an incident whose two entries are kept gives 1 + 1 + 2 + 2 = 6.
+        If intRowsAffected >= 2 Then  'There are at least 2 operations per incident
 
             SetIncidentDetails = True
 
