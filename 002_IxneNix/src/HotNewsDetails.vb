@@ -2,6 +2,7 @@ Imports Microsoft.ApplicationBlocks.Data
 Imports System.Data.SqlClient
 Imports System.Configuration
 Imports Microsoft.VisualBasic
+Imports System.Globalization
 
 ''' <summary>
 ''' One news item with its category and record type names, loaded by NewsID and saved back to
@@ -221,23 +222,23 @@ Public Class HotNewsDetails
             "RecordTypeID, CategoryID, NewsItem, NewsPublish)"
 
             ' DateEntered and LastEdit both get the current server time on insert, written with a
-            ' 12-hour clock and an AM/PM marker.
+            ' 24-hour clock in a culture-independent format.
             strValues = "('" & _
-            Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & _
-            Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', "
+            Now().ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & _
+            Now().ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
 
             ' An unset Date holds 0001-01-01, so a start date that was never set, or was loaded
             ' from a NULL column, is written back as NULL instead of as that date.
             If Format(datNewsStartDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues &= "NULL, "
             Else
-                strValues &= "'" & Format(datNewsStartDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues &= "'" & datNewsStartDate.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
             End If
 
             If Format(datNewsEndDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues &= "NULL, "
             Else
-                strValues &= "'" & Format(datNewsEndDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues &= "'" & datNewsEndDate.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
             End If
 
             strValues &= "@NewsTitle, " & _
@@ -273,20 +274,20 @@ Public Class HotNewsDetails
             intRecordTypeID.ToString & _
             ", CategoryID = " & intCategoryID.ToString & _
             ", NewsItem = @NewsItem" & _
-            ", LastEdit = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', "
+            ", LastEdit = '" & Now().ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
 
 
             ' Same rule as the insert: an unset date clears the stored date to NULL.
             If Format(datNewsStartDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommand &= "NewsStartDate = NULL, "
             Else
-                strCommand &= "NewsStartDate = '" & Format(datNewsStartDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommand &= "NewsStartDate = '" & datNewsStartDate.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
             End If
 
             If Format(datNewsEndDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strCommand &= "NewsEndDate = NULL, "
             Else
-                strCommand &= "NewsEndDate = '" & Format(datNewsEndDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strCommand &= "NewsEndDate = '" & datNewsEndDate.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', "
             End If
 
             'Check if Hot News item must be published
