@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 
+Imports System.Globalization
 Imports Microsoft.ApplicationBlocks.Data
 
 	''' <summary>
@@ -240,10 +241,10 @@ Imports Microsoft.ApplicationBlocks.Data
                 ' create the record.
                 strFields = "(IncidentTypeID, IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, Notes)"
                 ' DateEntered and LastUpdated are both stamped with Now() on the web server, so
-                ' the matching properties are not saved. The format uses a 12-hour clock with an
-                ' AM/PM marker, so 14:05 is written as 02:05:00 PM.
+                ' the matching properties are not saved. The format uses a 24-hour clock, so
+                ' 14:05 is written as 14:05:00.
                 strValues = "(" & _intIncidentTypeID.ToString & ", " & _intIncidentID.ToString & ", " & _intSiteID.ToString & ", " & intSiteValue.ToString & ", '" & _
-                        Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", " & _
+                        Now().ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & Now().ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", " & _
                         "@Notes )"
 
                 strSQL = "INSERT INTO tbl_IncidentType_NearMiss " & strFields & " VALUES " & strValues
@@ -252,7 +253,7 @@ Imports Microsoft.ApplicationBlocks.Data
                 ' An update keeps the SiteID, LoggedByID and DateEntered stored at insert. Only
                 ' SysReplication, LastUpdated, UpdatedByID and Notes change.
                 strSQL = "UPDATE tbl_IncidentType_NearMiss Set SysReplication = " & intSiteValue.ToString & ", " & _
-                        "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                        "LastUpdated = '" & Now().ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) & "', " & _
                         "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                         "Notes = @Notes " & _
                         "WHERE IncidentTypeID = " & _intIncidentTypeID.ToString & " AND IncidentID = " & _intIncidentID.ToString
