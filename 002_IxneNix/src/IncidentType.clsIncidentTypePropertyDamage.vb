@@ -241,10 +241,10 @@ Imports Microsoft.ApplicationBlocks.Data
                 ' create the record.
                 strFields = "(IncidentTypeID, IncidentID, SiteID, SysReplication, DateEntered, LastUpdated, LoggedByID, UpdatedByID, Notes)"
                 ' Both dates come from Now() on the web server, not from the DateEntered or
-                ' LastUpdated properties. The pattern is a 12-hour clock with AM/PM, so 09:30 in
-                ' the evening becomes 09:30:00 PM.
+                ' LastUpdated properties. The pattern is a 24-hour clock, so 09:30 in
+                ' the evening becomes 21:30:00.
                 strValues = "(" & _intIncidentTypeID.ToString & ", " & _intIncidentID.ToString & ", " & _intSiteID.ToString & ", " & intSiteValue.ToString & ", '" & _
-                        Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", " & _
+                        Now().ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Now().ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "', " & _intLoggedByID.ToString & ", " & _intUpdatedByID.ToString & ", " & _
                         "@Notes )"
 
                 strSQL = "INSERT INTO tbl_IncidentType_PropertyDamage " & strFields & " VALUES " & strValues
@@ -253,7 +253,7 @@ Imports Microsoft.ApplicationBlocks.Data
                 ' SiteID, LoggedByID and DateEntered stay as first inserted. The update touches
                 ' only SysReplication, LastUpdated, UpdatedByID and Notes.
                 strSQL = "UPDATE tbl_IncidentType_PropertyDamage Set SysReplication = " & intSiteValue.ToString & ", " & _
-                        "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                        "LastUpdated = '" & Now().ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                         "UpdatedByID = " & _intUpdatedByID.ToString & ", " & _
                         "Notes = @Notes " & _
                         "WHERE IncidentTypeID = " & _intIncidentTypeID.ToString & " AND IncidentID = " & _intIncidentID.ToString
