@@ -691,10 +691,10 @@ Public Class KnowledgeBase
         bolInsert = True 'Assume it is a new record, unless told otherwise
 
         'Test if the Knowledge Base record already exists
-        strSQL = "SELECT COUNT(ArticleNum) AS NumRec FROM tbl_kbarticles WHERE ArticleID = " & intArticleID.ToString()
+        strSQL = "SELECT COUNT(*) AS NumRec FROM tbl_kbarticles WHERE ArticleID = " & intArticleID.ToString()
 
-        ' COUNT(ArticleNum) counts only non-NULL ArticleNum values. A row whose ArticleNum is
-        ' NULL therefore counts as 0 and takes the insert path.
+        ' COUNT(*) counts every matching row, including one whose ArticleNum is NULL, so such
+        ' a row takes the update path.
         objReader = SQLHelper.ExecuteReader(strConnString, CommandType.Text, strSQL)
 
         intNumRec = 0
@@ -708,8 +708,8 @@ Public Class KnowledgeBase
         objReader.Close()
 
         If bolInsert = True Then
-            'Retrieve the current article counter
-            strSQL = "SELECT ArticleCount FROM tbl_kbcounters WHERE RecID=1"
+            'Reserve the next article counter value in one transaction and retrieve the value before it
+            strSQL = "BEGIN TRAN; UPDATE tbl_kbcounters SET ArticleCount = ArticleCount + 1 WHERE RecID=1; SELECT ArticleCount - 1 AS ArticleCount FROM tbl_kbcounters WHERE RecID=1; COMMIT TRAN"
 
             objReader = SQLHelper.ExecuteReader(strConnString, CommandType.Text, strSQL)
 
@@ -730,7 +730,7 @@ Public Class KnowledgeBase
             ' The counter is written before the INSERT runs, so a failed INSERT still leaves
             ' the counter advanced. Its row count is not checked, and intResult is overwritten
             ' by the save.
-            strSQL = "UPDATE tbl_kbcounters SET ArticleCount = " & intArticleID.ToString() & " Where RecID=1"
+            strSQL = "UPDATE tbl_kbcounters SET ArticleCount = " & intArticleID.ToString() & " Where RecID=1 AND ArticleCount < " & intArticleID.ToString()
 
             intResult = SQLHelper.ExecuteNonQuery(strConnString, CommandType.Text, strSQL)
 
@@ -742,13 +742,12 @@ Public Class KnowledgeBase
 
             ' Single quotes are doubled so the text stays inside its SQL literal, e.g. it's
             ' becomes it''s. ArticleDate and ArticleUpdate both get the current server time,
-            ' and KBID is always 1. The pattern uses a 12-hour clock: 14:05:09 becomes
-            ' 02:05:09 followed by the current culture's PM designator. SQL Server has to
-            ' parse that marker to keep the afternoon.
+            ' and KBID is always 1. The pattern uses a 24-hour clock, so 14:05:09 is written
+            ' as 14:05:09.
             strValues = "(" & intArticleID.ToString() & ", '" & _
             Replace(strArticleNum, "'", "''") & "', '" & Replace(strArticleTitle, "'", "''") & _
             "', 1, " & intRecordTypeID.ToString() & ", " & intCategoryID.ToString() & ", '" & _
-            Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & _
+            Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & _
             "', '" & Replace(strArticleGroup1, "'", "''") & "', '" & Replace(strArticleGroup2, "'", "''") & _
             "', '" & Replace(strArticleGroup3, "'", "''") & "', '" & Replace(strArticleGroup4, "'", "''") & _
             "', '" & Replace(strArticleGroup5, "'", "''") & "', '" & Replace(strSection1, "'", "''") & _
@@ -763,7 +762,7 @@ Public Class KnowledgeBase
             ' ArticleUpdate is refreshed with the current time.
             strSQL = "UPDATE tbl_kbarticles Set ArticleTitle = '" & Replace(strArticleTitle, "'", "''") & _
             "', RecordTypeID = " & intRecordTypeID.ToString() & ", CategoryID = " & intCategoryID.ToString() & _
-            ", ArticleUpdate = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', ArticleGroup1 = '" & _
+            ", ArticleUpdate = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', ArticleGroup1 = '" & _
             Replace(strArticleGroup1, "'", "''") & "', ArticleGroup2 = '" & Replace(strArticleGroup2, "'", "''") & _
             "', ArticleGroup3 = '" & Replace(strArticleGroup3, "'", "''") & "', ArticleGroup4 = '" & _
             Replace(strArticleGroup4, "'", "''") & "', ArticleGroup5 = '" & Replace(strArticleGroup5, "'", "''") & _
@@ -863,12 +862,14 @@ Public Class KnowledgeBase
                     iDNACount = iDNACount + 1
             End Select
 
-            ' The totals computed above are written as absolute values, not incremented in
-            ' SQL.
+            ' An existing row is incremented in SQL; a new row gets the totals computed
+            ' above.
             If bRecord = True Then
-                strSQL = "UPDATE tbl_kblog Set ArticleHits = " & iHitCount.ToString() & _
-                         ", ArticleYes = " & iYesCount.ToString() & ", ArticleNo = " & iNoCount.ToString() & _
-                         ", ArticleDNA = " & iDNACount.ToString() & " WHERE ArticleID = " & intArticleID.ToString()
+                strSQL = "UPDATE tbl_kblog Set ArticleHits = ISNULL(ArticleHits, 0) + 1" & _
+                         ", ArticleYes = ISNULL(ArticleYes, 0) + CASE WHEN " & intResponse.ToString() & " = 1 THEN 1 ELSE 0 END" & _
+                         ", ArticleNo = ISNULL(ArticleNo, 0) + CASE WHEN " & intResponse.ToString() & " = 2 THEN 1 ELSE 0 END" & _
+                         ", ArticleDNA = ISNULL(ArticleDNA, 0) + CASE WHEN " & intResponse.ToString() & " = 3 THEN 1 ELSE 0 END" & _
+                         " WHERE ArticleID = " & intArticleID.ToString()
 
             Else
                 Dim strFields As String = "(ArticleID, ArticleHits, ArticleYes, ArticleNo, ArticleDNA)"
