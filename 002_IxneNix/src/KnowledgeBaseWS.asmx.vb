@@ -71,60 +71,60 @@ Public Class knowledgebase1
 
         'Build up the XML string.
         Dim strOutput As String = "<Article>" _
-                                    & "<ArticleNum>" & KnowledgeBase.ArticleNum & "</ArticleNum>" _
+                                    & "<ArticleNum>" & EscapeText(CStr(KnowledgeBase.ArticleNum)) & "</ArticleNum>" _
                                     & "<ArticleID>" & KnowledgeBase.ArticleID.ToString
 
 
         Dim strOutput2 As String = "</ArticleID>" _
                                    & "<ArticleRecordTypeID>" & KnowledgeBase.RecordTypeID.ToString _
                                    & "</ArticleRecordTypeID>" _
-                                   & "<ArticleRecordType>" & KnowledgeBase.RecordType _
+                                   & "<ArticleRecordType>" & Replace(KnowledgeBase.RecordType, "<", "&lt;") _
                                    & "</ArticleRecordType>" _
-                                   & "<ArticleURL>" & KnowledgeBase.ArticleURL _
+                                   & "<ArticleURL>" & EscapeText(KnowledgeBase.ArticleURL) _
                                    & "</ArticleURL>" _
-                                   & "<ArticleTitle>" & KnowledgeBase.ArticleTitle _
+                                   & "<ArticleTitle>" & Replace(KnowledgeBase.ArticleTitle, "<", "&lt;") _
                                    & "</ArticleTitle>" _
                                    & "<CategoryID>" & CStr(KnowledgeBase.CategoryID) _
                                    & "</CategoryID>" _
-                                   & "<Category>" & KnowledgeBase.Category _
+                                   & "<Category>" & Replace(KnowledgeBase.Category, "<", "&lt;") _
                                    & "</Category>" _
-                                   & "<ArticleGroup1>" & KnowledgeBase.ArticleGroup1 _
+                                   & "<ArticleGroup1>" & Replace(KnowledgeBase.ArticleGroup1, "<", "&lt;") _
                                    & "</ArticleGroup1>" _
-                                   & "<ArticleGroup2>" & KnowledgeBase.ArticleGroup2 _
+                                   & "<ArticleGroup2>" & Replace(KnowledgeBase.ArticleGroup2, "<", "&lt;") _
                                    & "</ArticleGroup2>" _
-                                   & "<ArticleGroup3>" & KnowledgeBase.ArticleGroup3 _
+                                   & "<ArticleGroup3>" & Replace(KnowledgeBase.ArticleGroup3, "<", "&lt;") _
                                    & "</ArticleGroup3>" _
-                                   & "<ArticleGroup4>" & KnowledgeBase.ArticleGroup4 _
+                                   & "<ArticleGroup4>" & Replace(KnowledgeBase.ArticleGroup4, "<", "&lt;") _
                                    & "</ArticleGroup4>" _
-                                   & "<ArticleGroup5>" & KnowledgeBase.ArticleGroup5 _
+                                   & "<ArticleGroup5>" & Replace(KnowledgeBase.ArticleGroup5, "<", "&lt;") _
                                    & "</ArticleGroup5>" _
-                                   & "<Heading1><![CDATA[" & KnowledgeBase.Heading1 _
+                                   & "<Heading1><![CDATA[" & CDataText(KnowledgeBase.Heading1) _
                                    & "]]></Heading1>" _
-                                   & "<Heading2><![CDATA[" & KnowledgeBase.Heading2 _
+                                   & "<Heading2><![CDATA[" & CDataText(KnowledgeBase.Heading2) _
                                    & "]]></Heading2>" _
-                                   & "<Heading3><![CDATA[" & KnowledgeBase.Heading3 _
+                                   & "<Heading3><![CDATA[" & CDataText(KnowledgeBase.Heading3) _
                                    & "]]></Heading3>" _
-                                   & "<Heading4><![CDATA[" & KnowledgeBase.Heading4 _
+                                   & "<Heading4><![CDATA[" & CDataText(KnowledgeBase.Heading4) _
                                    & "]]></Heading4>" _
-                                   & "<Heading5><![CDATA[" & KnowledgeBase.Heading5 _
+                                   & "<Heading5><![CDATA[" & CDataText(KnowledgeBase.Heading5) _
                                    & "]]></Heading5>" _
-                                   & "<Heading6><![CDATA[" & KnowledgeBase.Heading6 _
+                                   & "<Heading6><![CDATA[" & CDataText(KnowledgeBase.Heading6) _
                                    & "]]></Heading6>" _
-                                   & "<Heading7><![CDATA[" & KnowledgeBase.Heading7 _
+                                   & "<Heading7><![CDATA[" & CDataText(KnowledgeBase.Heading7) _
                                    & "]]></Heading7>" _
-                                   & "<Section1><![CDATA[" & KnowledgeBase.Section1 _
+                                   & "<Section1><![CDATA[" & CDataText(KnowledgeBase.Section1) _
                                    & "]]></Section1>" _
-                                   & "<Section2><![CDATA[" & KnowledgeBase.Section2 _
+                                   & "<Section2><![CDATA[" & CDataText(KnowledgeBase.Section2) _
                                    & "]]></Section2>" _
-                                   & "<Section3><![CDATA[" & KnowledgeBase.Section3 _
+                                   & "<Section3><![CDATA[" & CDataText(KnowledgeBase.Section3) _
                                    & "]]></Section3>" _
-                                   & "<Section4><![CDATA[" & KnowledgeBase.Section4 _
+                                   & "<Section4><![CDATA[" & CDataText(KnowledgeBase.Section4) _
                                    & "]]></Section4>" _
-                                   & "<Section5><![CDATA[" & KnowledgeBase.Section5 _
+                                   & "<Section5><![CDATA[" & CDataText(KnowledgeBase.Section5) _
                                    & "]]></Section5>" _
-                                   & "<Section6><![CDATA[" & KnowledgeBase.Section6 _
+                                   & "<Section6><![CDATA[" & CDataText(KnowledgeBase.Section6) _
                                    & "]]></Section6>" _
-                                   & "<Section7><![CDATA[" & KnowledgeBase.Section7 _
+                                   & "<Section7><![CDATA[" & CDataText(KnowledgeBase.Section7) _
                                    & "]]></Section7>" _
                                  & "</Article>"
 
@@ -133,6 +133,14 @@ Public Class knowledgebase1
         xmlDocOutput.LoadXml(strOutput)
         Return xmlDocOutput
 
+    End Function
+
+    Private Function EscapeText(ByVal strValue As String) As String
+        Return Replace(Replace(strValue, "&", "&amp;"), "<", "&lt;")
+    End Function
+
+    Private Function CDataText(ByVal strValue As String) As String
+        Return Replace(strValue, "]]>", "]]]]><![CDATA[>")
     End Function
 
 End Class

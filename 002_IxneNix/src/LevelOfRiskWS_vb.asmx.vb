@@ -132,8 +132,8 @@ Public Class LevelOfRisk
             systemTools = Nothing
         End If
 
-        strShortDesc = Replace(strShortDesc, "&", "&amp;")
-        strDesc = Replace(strDesc, "&", "&amp;")
+        strShortDesc = Replace(Replace(strShortDesc, "&", "&amp;"), "<", "&lt;")
+        strDesc = Replace(Replace(strDesc, "&", "&amp;"), "<", "&lt;")
 
         strOutput = "<levelofrisk><riskdata><riskid>" & intRiskID.ToString _
                         & "</riskid><shortdescription>" & strShortDesc _
