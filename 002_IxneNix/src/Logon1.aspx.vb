@@ -21,6 +21,7 @@ Public Class Logon1
     Dim intSiteID As Integer = CInt(System.Configuration.ConfigurationSettings.AppSettings("SiteID"))
     Dim oUtils As New utils1
     Dim blnMultiSite As Boolean = False
+    Dim blnLogonChecked As Boolean = False
     Public oUserDetails As New UserDetails
 
 #Region " Web Form Designer Generated Code "
@@ -90,7 +91,9 @@ Public Class Logon1
             Page.DataBind()
         Else 'Do this if the page has been posted
 
-            CheckLogon()
+            If Request.Form(btnSet.UniqueID) Is Nothing AndAlso Request.Form("__EVENTTARGET") <> btnSet.UniqueID Then
+                CheckLogon()
+            End If
             pgBody.Attributes.Add("onload", "window.focus();")
         End If
     End Sub
@@ -98,6 +101,9 @@ Public Class Logon1
 
     Public Sub btnSet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSet.ServerClick
 
+        If lstSites.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         Dim intMultiSiteID As Integer = CInt(lstSites.SelectedValue)
         Dim strMultiSiteDSN As String
         Dim strMultiSiteName As String = lstSites.SelectedItem.Text
@@ -111,7 +117,9 @@ Public Class Logon1
 
     Public Sub btnLogon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogon.ServerClick
 
-        CheckLogon()
+        If Not blnLogonChecked Then
+            CheckLogon()
+        End If
 
     End Sub
 
@@ -203,6 +211,7 @@ Public Class Logon1
         Dim strUsername As String = txtUsername.Text
         Dim strErrorMessage As String
         Dim intUserRecNum As Integer
+        blnLogonChecked = True
         strLogonPassword = ""
         If hdnPassword.Value <> "" Then
             strLogonPassword = hdnPassword.Value
