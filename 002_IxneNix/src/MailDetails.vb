@@ -343,7 +343,14 @@ Public Class MailDetails
         objReader.Close()
         objReader = Nothing
 
-        Dim arParms As SqlParameter() = Nothing
+        Dim arParms As SqlParameter() = New SqlParameter() { _
+            New SqlParameter("@MailFrom", "" & Me._strMailFrom), _
+            New SqlParameter("@MailTo", "" & Me._strMailTo), _
+            New SqlParameter("@MailCc", "" & Me._strMailCc), _
+            New SqlParameter("@MailBcc", "" & Me._strMailBcc), _
+            New SqlParameter("@Headers", "" & Me._strHeaders), _
+            New SqlParameter("@Subject", "" & Me._strSubject), _
+            New SqlParameter("@Body", "" & Me._strBody)}
 
         If blnDoInsert Then
 
@@ -357,23 +364,24 @@ Public Class MailDetails
                 Me._intMailID.ToString & ", " & _
                 Me._intSiteID.ToString & ", " & _
                 intSysReplication.ToString & ", '" & _
-                Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', '" & _
-                Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                Now.ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', '" & _
+                Now.ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                 Me._intLoggedByID.ToString & ", " & _
                 Me._intUpdatedByID.ToString & ", " & _
                 "@MailFrom, @MailTo, @MailCc, @MailBcc, @Headers, @Subject, @Body, " & _
                 Me._intIsUnread.ToString & ")"
 
-            arParms = New SqlParameter() { _
-                New SqlParameter("@MailFrom", "" & Me._strMailFrom), _
-                New SqlParameter("@MailTo", "" & Me._strMailTo), _
-                New SqlParameter("@MailCc", "" & Me._strMailCc), _
-                New SqlParameter("@MailBcc", "" & Me._strMailBcc), _
-                New SqlParameter("@Headers", "" & Me._strHeaders), _
-                New SqlParameter("@Subject", "" & Me._strSubject), _
-                New SqlParameter("@Body", "" & Me._strBody)}
-
             strSQL = "INSERT INTO tbl_Mailbox " & strInsField & " VALUES " & strInsValue
+        Else
+            strSQL = "UPDATE tbl_Mailbox SET " & _
+                "SiteID = " & Me._intSiteID.ToString & ", " & _
+                "SysReplication = " & intSysReplication.ToString & ", " & _
+                "LastUpdated = '" & Now.ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
+                "UpdatedByID = " & Me._intUpdatedByID.ToString & ", " & _
+                "MailFrom = @MailFrom, MailTo = @MailTo, MailCc = @MailCc, MailBcc = @MailBcc, " & _
+                "Headers = @Headers, Subject = @Subject, Body = @Body, " & _
+                "IsUnread = " & Me._intIsUnread.ToString & _
+                " WHERE MailID = " & Me._intMailID.ToString
         End If
 
         ' Initialise Records Effected
