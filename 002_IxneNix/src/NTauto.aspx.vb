@@ -52,6 +52,9 @@ Public Class ntautologon
             Else
                 strReqURL = "default.aspx"
             End If
+            If Not IsLocalUrl(strReqURL) Then
+                strReqURL = "default.aspx"
+            End If
             If Logon_Check() Then
                 Response.Redirect(strReqURL)
             Else
@@ -107,7 +110,24 @@ Public Class ntautologon
             End If
         Catch ex As Exception
             Exit Function
+        Finally
+            If Not dtrGetPassword Is Nothing Then
+                dtrGetPassword.Close()
+            End If
         End Try
 
+    End Function
+
+    Private Function IsLocalUrl(ByVal strUrl As String) As Boolean
+        Dim strTest As String = strUrl.Trim()
+        If strTest.StartsWith("//") OrElse strTest.StartsWith("/\") OrElse strTest.StartsWith("\") Then
+            Return False
+        End If
+        Dim intColon As Integer = strTest.IndexOf(":")
+        If intColon < 0 Then
+            Return True
+        End If
+        Dim intSep As Integer = strTest.IndexOfAny(New Char() {"/"c, "?"c, "#"c})
+        Return intSep >= 0 AndAlso intSep < intColon
     End Function
 End Class
