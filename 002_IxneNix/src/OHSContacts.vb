@@ -876,7 +876,7 @@ Public Class OHSContacts
             strSQL = "UPDATE tbl_Contacts Set " & _
             "CID = " & intCID.ToString & ", " & _
             "SiteID = " & intSiteID.ToString & ", " & _
-            "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+            "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
             "Username = '" & Replace(strUsername, "'", "''") & "', " & _
             "Password = '" & Replace(strPassword, "'", "''") & "', " & _
             "Title = '" & Replace(strTitle, "'", "''") & "', " & _
@@ -923,13 +923,20 @@ Public Class OHSContacts
             "LogonStatus = " & DBBoolean(blnLogonStatus) & ", " & _
             "CanRunReports = " & DBBoolean(blnCanRunReports) & ", " & _
             "CanRunAdminReports = " & DBBoolean(blnCanRunAdminReports) & ", " & _
+            "bCustom1 = " & DBBoolean(blnBCustom1) & ", " & _
+            "bCustom2 = " & DBBoolean(blnBCustom2) & ", " & _
+            "bCustom3 = " & DBBoolean(blnBCustom3) & ", " & _
+            "tCustom1 = '" & Replace(strTCustom1, "'", "''") & "', " & _
+            "tCustom2 = '" & Replace(strTCustom2, "'", "''") & "', " & _
+            "tCustom3 = '" & Replace(strTCustom3, "'", "''") & "', " & _
             "SysReplication = " & NewReplicationValue.ToString & _
             " WHERE RecNum = " & intID.ToString
             intResult = SqlHelper.ExecuteNonQuery(vsvDatabase, CommandType.Text, strSQL)
 
         Else
             'make a unique Tbl_COunter for a new record
-            strSQL = "SELECT UnmanagedContacts From tbl_Counters Where RecID = 1"
+            strSQL = "BEGIN TRAN; UPDATE tbl_Counters SET UnmanagedContacts = UnmanagedContacts - 1 Where RecID = 1; " & _
+            "SELECT UnmanagedContacts + 1 AS UnmanagedContacts FROM tbl_Counters Where RecID = 1; COMMIT TRAN"
             dtrDataReader = SqlHelper.ExecuteReader(vsvDatabase, CommandType.Text, strSQL)
             If dtrDataReader.Read Then
                 NewID = CInt(dtrDataReader.Item("UnmanagedContacts"))
@@ -938,7 +945,7 @@ Public Class OHSContacts
             intID = NewID
             dtrDataReader.Close()
 
-            strSQL = "UPDATE tbl_Counters SET UnmanagedContacts = " & NewID.ToString & " Where RecID=1"
+            strSQL = "UPDATE tbl_Counters SET UnmanagedContacts = " & NewID.ToString & " Where RecID=1 AND UnmanagedContacts > " & NewID.ToString
             intResult = SqlHelper.ExecuteNonQuery(vsvDatabase, CommandType.Text, strSQL)
 
             strFields = "(RecNum, SiteID, CID, " & _

@@ -231,6 +231,8 @@ Public Class manage_user_details
         End If
 
         Dim intUserType As Integer
+        oContactDetails.ID = intRecnum
+        oContactDetails.Get_ContactDetails()
         oContactDetails.CID = intCID
 
         oContactDetails.SiteID = intSiteID
