@@ -16,11 +16,11 @@ Public Class RecordTypeDetails
 	''' </summary>
 	Private Shared _strConnectionString As String
 	''' <summary>
-	''' Shared, like the connection string. The nested DueDateSettings reads and writes rows under
-	''' this value, so it must hold the intended record type before any due-date load or save.
-	''' Changing it on any instance changes it for all.
+	''' Per instance. The nested DueDateSettings reads and writes rows under the shared
+	''' _intDueDateRecordTypeID, which is set from this value before any due-date load or save.
 	''' </summary>
-	Private Shared _intRecordTypeID As Integer
+	Private _intRecordTypeID As Integer
+	Private Shared _intDueDateRecordTypeID As Integer
 	Private _strRecordType As String
 	Private _strRecordDescription As String
 	Private _strPrimaryDisplayName As String
@@ -78,6 +78,7 @@ Public Class RecordTypeDetails
 		End Get
 		Set
 			_intRecordTypeID = Value
+			_intDueDateRecordTypeID = Value
 		End Set
 	End Property
 	
@@ -518,7 +519,7 @@ Public Class RecordTypeDetails
 	#Region " Methods "
 	
 	''' <summary>
-	''' Loads the record type named by the shared RecordTypeID. Returns True only if its row exists,
+	''' Loads the record type named by this instance's RecordTypeID. Returns True only if its row exists,
 	''' and on False leaves all fields unchanged.
 	''' </summary>
 	Public Function GetRecordTypeDetails() As Boolean
@@ -664,6 +665,7 @@ Public Class RecordTypeDetails
 		' DueDates is only replaced when the record type row exists. Otherwise it, like every
 		' other field, keeps its previous value.
 		If blnRTID Then
+			_intDueDateRecordTypeID = _intRecordTypeID
 			Dim colDueDates As New Collection
 			' Only priorities 1 to 10 are looked up. Priorities without a row are skipped, so the
 			' collection can hold fewer than 10 items. An item's index then need not equal its
@@ -774,17 +776,18 @@ Public Class RecordTypeDetails
 		' (1) with no visual-alerts row (0) gives 1, so -1 is not returned.
 		intRows += SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQLQuery)
 
-		' DueDates must be set before this call, or .Count throws. Each item is saved under the
-		' shared RecordTypeID. On an insert that is the new identity read back above, so this loop
+		' DueDates must be set before this call, or .Count throws. Each item is saved under this
+		' instance's RecordTypeID. On an insert that is the new identity read back above, so this loop
 		' must stay after that read.
+		_intDueDateRecordTypeID = _intRecordTypeID
 		For intCount = 1 To DueDates.Count
 			Dim objDueDates As New DueDateSettings
 			objDueDates = DueDates.Item(intCount)
 			objDueDates.SetDueDateSetting()
 		Next
 
-		' Due dates have already been saved by this point. Setting -1 here also changes the shared
-		' RecordTypeID seen by every instance.
+		' Due dates have already been saved by this point. Setting -1 here changes this instance's
+		' RecordTypeID.
 		If intRows = 0 Then
 			_intRecordTypeID = -1
 		End If
@@ -862,9 +865,9 @@ Public Class RecordTypeDetails
 			Dim drView As SqlClient.SqlDataReader
 			Dim strSQLQuery As String
 
-			' Filters on the outer class's shared RecordTypeID and only the first matching row is
+			' Filters on the outer class's shared due-date record type ID and only the first matching row is
 			' read.
-			strSQLQuery = "SELECT DisplayLabel, NumMins, AbsoluteMins FROM tbl_RecordTypeDueDates WHERE RecordTypeID = " & _intRecordTypeID.ToString & " AND PriorityID = " & _intPriorityID.ToString
+			strSQLQuery = "SELECT DisplayLabel, NumMins, AbsoluteMins FROM tbl_RecordTypeDueDates WHERE RecordTypeID = " & _intDueDateRecordTypeID.ToString & " AND PriorityID = " & _intPriorityID.ToString
 
 			drView = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLQuery)
 
@@ -905,13 +908,13 @@ Public Class RecordTypeDetails
 
 			' Delete then insert runs as two separate commands. If the insert fails, this priority
 			' is left with no row.
-			strSQLQuery = "DELETE FROM tbl_RecordTypeDueDates WHERE RecordTypeID = " & _intRecordTypeID.ToString & " AND PriorityID = " & _intPriorityID.ToString
+			strSQLQuery = "DELETE FROM tbl_RecordTypeDueDates WHERE RecordTypeID = " & _intDueDateRecordTypeID.ToString & " AND PriorityID = " & _intPriorityID.ToString
 			intRows = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQLQuery)
 
 			strSQLQueryFields = "(RecordTypeID, PriorityID, DisplayLabel, NumMins, AbsoluteMins)"
 
 			Dim strSQLQueryValues As String
-			strSQLQueryValues = "(" & _intRecordTypeID.ToString & ", " & _intPriorityID.ToString & ", '" & Replace(_strDisplayLabel, "'", "''") & "', " & _intNumMins.ToString & ", " & RecordTypeDetails.DBBoolean(_blnAbsoluteMins) & ")"
+			strSQLQueryValues = "(" & _intDueDateRecordTypeID.ToString & ", " & _intPriorityID.ToString & ", '" & Replace(_strDisplayLabel, "'", "''") & "', " & _intNumMins.ToString & ", " & RecordTypeDetails.DBBoolean(_blnAbsoluteMins) & ")"
 
 			strSQLQuery = "INSERT INTO tbl_RecordTypeDueDates " & strSQLQueryFields & " VALUES " & strSQLQueryValues
 
