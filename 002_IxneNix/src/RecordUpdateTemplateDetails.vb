@@ -6,6 +6,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web.Mail
 Imports System.Math
+Imports System.Globalization
 Imports Microsoft.ApplicationBlocks.Data
 
 ''' <summary>
@@ -174,11 +175,11 @@ Public Class RecordUpdateTemplateDetails
         If intTemplateID = 0 Then
 
             strFields = "(TemplateName, DateEntered, LastUpdated, UpdateTypeID, MailTo, MailCc, MailBcc, Subject, Body, SignatureID )"
-            ' Times come from the web server's clock and are written as text. The "tt" AM/PM
-            ' marker is needed because "hh" is a 12-hour field, so without it 1 AM and 1 PM would
-            ' be written the same.
-            strValues = "(@TemplateName, '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt")
-            strValues = strValues & "', '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & intUpdateTypeID.ToString()
+            ' Times come from the web server's clock and are written as text. The 24-hour "HH"
+            ' field and the invariant culture keep 1 AM and 1 PM distinct and the text the same
+            ' under any server culture.
+            strValues = "(@TemplateName, '" & Now.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture)
+            strValues = strValues & "', '" & Now.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture) & "', " & intUpdateTypeID.ToString()
             strValues = strValues & ", @MailTo, @MailCc, @MailBcc, @Subject, @Body, " & intSignatureID.ToString() & " )"
             ' The trailing SELECT returns the new TemplateID so the reader below can pick it up.
             ' @@IDENTITY is the last identity created on this connection in any scope, including
@@ -187,7 +188,7 @@ Public Class RecordUpdateTemplateDetails
 
         Else
 
-            strSQL1 = "UPDATE tbl_RecordUpdateTemplates Set TemplateName = @TemplateName, LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt")
+            strSQL1 = "UPDATE tbl_RecordUpdateTemplates Set TemplateName = @TemplateName, LastUpdated = '" & Now.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture)
             strSQL1 = strSQL1 & "', UpdateTypeID = " & intUpdateTypeID.ToString() & ", MailTo = @MailTo, MailCc = @MailCc, MailBcc = @MailBcc, Subject = @Subject, Body = @Body, SignatureID = " & intSignatureID.ToString()
             strSQL1 = strSQL1 & " WHERE TemplateID = " & intTemplateID.ToString()
 
