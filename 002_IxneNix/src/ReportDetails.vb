@@ -259,10 +259,10 @@ Public Class ReportDetails
         If Not blnFound Then
 
             strFields = "(ReportName, DateEntered, LastUpdated, Description, Report, Security, Status)"
-            ' Both timestamps are the server's current time as 12-hour text with an AM/PM marker.
+            ' Both timestamps are the server's current time as 24-hour text.
             ' DateEntered is written only here, on insert.
-            strValues = "(@ReportName, '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt")
-            strValues = strValues & "', '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', @Description"
+            strValues = "(@ReportName, '" & Format(Now, "yyyy/MM/dd HH:mm:ss")
+            strValues = strValues & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', @Description"
             strValues = strValues & ", @Report, " & intSecurity.ToString() & ", "
 
             ' Status is concatenated into the statement, so it must be written as the literal 1 or
@@ -281,7 +281,7 @@ Public Class ReportDetails
 
         Else
 
-            strSQL1 = "UPDATE tbl_Reports Set ReportName = @ReportName, LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt")
+            strSQL1 = "UPDATE tbl_Reports Set ReportName = @ReportName, LastUpdated = '" & Format(Now, "yyyy/MM/dd HH:mm:ss")
             strSQL1 = strSQL1 & "', Description = @Description, Report = @Report, Security = " & intSecurity.ToString() & ", "
 
             If blnStatus = True Then
