@@ -81,7 +81,7 @@ Public Class SecurityCheck
         If Not strAppPath = "" Then
 
             strReplace = "/" & strAppPath
-            strScriptName = Replace(strScriptName, strReplace, "", , , 1)
+            strScriptName = Replace(strScriptName, strReplace, "", , 1)
 
         Else
 
