@@ -50,6 +50,7 @@ Public Class SystemTools
 
             dtrLabels = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQL)
 
+            Try
             ' Hashtable.Add throws on a repeated SystemLabel, and the Catch then ends the loop.
             ' Only labels read before the duplicate are returned. Any other read error likewise
             ' gives a partial or empty table rather than an exception.
@@ -61,7 +62,9 @@ Public Class SystemTools
                 End If
             Loop
 
-            dtrLabels.Close()
+            Finally
+                dtrLabels.Close()
+            End Try
             dtrLabels = Nothing
 
         Catch ex As Exception
