@@ -35,6 +35,7 @@ Public Class asset_attachments
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         objConnect.ConnectionString = strConnect
         objConnect.Open()
+        Try
         Dim intActionCount As Integer = 0
         _intCallID = 0
         _strUpdateGUID = ""
@@ -79,6 +80,9 @@ Public Class asset_attachments
             objConnect.Close()
             Page.DataBind()
         End If
+        Finally
+            objConnect.Close()
+        End Try
     End Sub
 
     Function Show_Attachments(ByVal intActionCount, ByVal _intCallID, ByVal _strUpdateGUID)
@@ -96,6 +100,7 @@ Public Class asset_attachments
             dgAttachments.Columns(1).Visible = False
             dgAttachments.Columns(3).Visible = False
         End If
+        If strSQL = "" Then Exit Function
         objDataAdapter = New OleDbDataAdapter(strSQL, objConnect)
         If _strUpdateGUID <> "" Then objDataAdapter.SelectCommand.Parameters.AddWithValue("?", _strUpdateGUID)
         objDataAdapter.Fill(objDataSet, "Attachments")
