@@ -173,7 +173,12 @@ Public Class asset_list
             If Not IsDBNull(objDataRowView("AssetID")) Then intAssetID = CInt(objDataRowView("AssetID"))
             If Not IsDBNull(objDataRowView("AssetDisplayID")) Then
                 strAssetDisplayID = CStr(objDataRowView("AssetDisplayID"))
+                strAssetDisplayID = Replace(strAssetDisplayID, "\", "\\")
                 strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
+                strAssetDisplayID = Replace(strAssetDisplayID, vbCr, "\r")
+                strAssetDisplayID = Replace(strAssetDisplayID, vbLf, "\n")
+                strAssetDisplayID = Replace(strAssetDisplayID, ChrW(&H2028), "\u2028")
+                strAssetDisplayID = Replace(strAssetDisplayID, ChrW(&H2029), "\u2029")
             End If
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intAssetID.ToString & "', '" & strAssetDisplayID & "');"
             objArgs.Item.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & intAssetID.ToString & "');"
