@@ -178,9 +178,14 @@ Public Class asset_search
             txtKeywords.Text = strKeywords
 
             Call Asset_Search_By_Page(strKeywords, intSearchWithin, intStatus, intOrderByID, intPageNum, intPageSize, intTotalRecords)
-            lblPageNum.Text = intPageNum.ToString()
 
             intMaxPages = Math.Ceiling(intTotalRecords / intPageSize)
+            If intTotalRecords > 0 And intPageNum > intMaxPages Then
+                intPageNum = intMaxPages
+                Call Asset_Search_By_Page(strKeywords, intSearchWithin, intStatus, intOrderByID, intPageNum, intPageSize, intTotalRecords)
+                intMaxPages = Math.Ceiling(intTotalRecords / intPageSize)
+            End If
+            lblPageNum.Text = intPageNum.ToString()
             lblNumPages.Text = intMaxPages.ToString()
             lblNumRecords.Text = intTotalRecords.ToString()
 
