@@ -57,14 +57,12 @@ Public Class email_details
                 oMailDetails1.Region = intRegionID
                 oMailDetails1.ConnectionString = strConnect
 
-                If oMailDetails1.Get_Details(intMailID) Then
+                If oSecurityCheck.RunCheck() AndAlso oMailDetails1.Get_Details(intMailID) Then
 
                     boolAccessCheck = True
 
                 End If
             End If
-
-            boolAccessCheck = True
 
 
             If boolAccessCheck Then
@@ -184,7 +182,7 @@ Public Class email_details
                         objReturnString &= "<a href='getattachment.aspx?siteid=" & strSiteID & "&actioncount=" & intActionCount.ToString & _
                                                 "&seqnum=" & intLineCount.ToString & "' target='_blank'>" & _
                                                 "<img src='images/attach1.gif' width='15' height='16' border='0' " & _
-                                                "alt='Click to view attachment, right-click to save' hspace='2' vspace='0'>" & ds.Tables(0).Rows(i).Item("Filename") & "&nbsp;" & _
+                                                "alt='Click to view attachment, right-click to save' hspace='2' vspace='0'>" & Server.HtmlEncode(CStr(ds.Tables(0).Rows(i).Item("Filename"))) & "&nbsp;" & _
                                                 strFileSize & "</a>&nbsp;"
 
                         intEventCount += 1
