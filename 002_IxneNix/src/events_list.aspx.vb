@@ -128,6 +128,7 @@ Public Class events_list
             If IsDBNull(dvItem("EventID")) = False Then intEventID = CInt(dvItem("EventID"))
             If IsDBNull(dvItem("EventTitle")) = False Then
                 strEventTitle = CStr(dvItem("EventTitle"))
+                strEventTitle = Replace(strEventTitle, "\", "\\")
                 strEventTitle = Replace(strEventTitle, "'", "\'")
             End If
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intEventID.ToString & "', '" & strEventTitle & "');"

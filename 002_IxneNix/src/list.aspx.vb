@@ -144,6 +144,7 @@ Public Class article_list
             End If
             If Not IsDBNull(drvResults("ArticleTitle")) Then
                 strArticleTitle = CType(drvResults("ArticleTitle"), String)
+                strArticleTitle = Replace(strArticleTitle, "\", "\\")
                 strArticleTitle = Replace(strArticleTitle, "'", "\'")
             End If
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intArticleID.ToString() & "', '" & strArticleTitle & "');"

@@ -194,6 +194,7 @@ Public Class record_assets
             End If
             If IsDBNull((drvData("AssetDisplayID"))) = False Then
                 strDisplayID = CType(drvData("AssetDisplayID"), String)
+                strDisplayID = Replace(strDisplayID, "\", "\\")
                 strDisplayID = Replace(strDisplayID, "'", "\'")
             End If
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intRecordID.ToString & "', '" & strDisplayID & "');"

@@ -79,7 +79,7 @@ Public Class recordtype_list
 
 			If Not IsDBNull(drvRow("RecordTypeID")) Then intRecordTypeID = CInt(drvRow("RecordTypeID"))
 			strRecordType = "" & drvRow("RecordType")
-			strRecordTypeAdj = Replace(strRecordType, Chr(39), "\'")
+			strRecordTypeAdj = Replace(Replace(strRecordType, "\", "\\"), Chr(39), "\'")
 
 			lblRecordType.Text = strRecordType
 

@@ -156,6 +156,7 @@ Dim strReportName As String = ""
 If Not IsDBNull(drvRow("ReportID")) Then intReportID = CInt(drvRow("ReportID"))
 If Not IsDBNull(drvRow("ReportName")) Then
 	strReportName = CStr(drvRow("ReportName"))
+	strReportName = Replace(strReportName, "\", "\\")
 	strReportName = Replace(strReportName, Chr(39), "\'")
 End If
 
