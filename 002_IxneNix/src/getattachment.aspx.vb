@@ -123,6 +123,7 @@ Public Class getattachment
 
                             Response.BinaryWrite(CType(objFileObject, Byte()))
 
+                            rs.Close()
                             Response.End()
 
                         End If
@@ -145,7 +146,11 @@ Public Class getattachment
 
         'Get the extension in the file name
         If Len(strFileName) <> 0 Then
-            strExtension = Mid(strFileName, Len(strFileName) - 2, 3)
+            If InStrRev(strFileName, ".") > 0 Then
+                strExtension = Mid(strFileName, InStrRev(strFileName, ".") + 1)
+            Else
+                strExtension = Mid(strFileName, Len(strFileName) - 2, 3)
+            End If
 
             If hshFileTypes.ContainsKey(UCase(strExtension)) Then
                 strMimeType = hshFileTypes(UCase(strExtension))
