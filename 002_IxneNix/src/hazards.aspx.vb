@@ -557,7 +557,7 @@ Public Class hazards : Inherits System.Web.UI.Page
 
                 ' Overdue means the due day is before today's calendar day. A due time earlier
                 ' today does not count.
-                If (DateDiff(DateInterval.Day, System.DateTime.Now, dtmDueDate) < 0) And (drv("StatusID") <> 3) And (drv("StatusID") <> 6) Then
+                If (dtmDueDate.Date < System.DateTime.Today) And (drv("StatusID") <> 3) And (drv("StatusID") <> 6) Then
                     lblDate.Text = dateDue & "<br><b><font color=" & Chr(34) & "#FF0000" & Chr(34) & ">" & "Overdue</font></b>"
                 Else
                     lblDate.Text = dateDue

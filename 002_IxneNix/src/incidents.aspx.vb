@@ -526,7 +526,7 @@ Public Class incidents
         End If
 
         'format due date (incomplete actions) and highlight if overdue
-        If DateDiff(DateInterval.Day, System.DateTime.Now, dteReviewDate) < 0 And Not ((objDataRowView("StatusID") = 3) Or (objDataRowView("StatusID") = 6)) Then
+        If dteReviewDate.Date < System.DateTime.Today And Not ((objDataRowView("StatusID") = 3) Or (objDataRowView("StatusID") = 6)) Then
             objLabel.Text = strHyperLinkColor & "<br><b><font color=" & Chr(34) & "#FF0000" & Chr(34) & ">Overdue</font></b>"
         Else
             objLabel.Text = strHyperLinkColor
