@@ -99,7 +99,10 @@ Public Class kb_search
         Dim intKeywordArrayCount As Integer
 
         If intUseKeywordArray = True Then
-            strKeywordSearchArray = Split(strKeyWords, " ")
+            strKeywordSearchArray = strKeyWords.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            If strKeywordSearchArray.Length = 0 Then
+                strKeywordSearchArray = New String() {""}
+            End If
             intKeywordArrayCount = UBound(strKeywordSearchArray)
         Else
             intKeywordArrayCount = 0
@@ -117,7 +120,7 @@ Public Class kb_search
 
 
         strSQL = "SELECT TOP 50 tbl_kbarticles.ArticleNum, tbl_kbarticles.ArticleID, tbl_kbarticles.ArticleTitle, tbl_kbarticles.ArticleDate, tbl_kbarticles.ArticleUpdate, tbl_kbarticles.ArticleGroup1, tbl_kbarticles.ArticleGroup2, tbl_kbarticles.ArticleGroup3, tbl_kbarticles.ArticleGroup4, tbl_kbarticles.ArticleGroup5, tbl_kbarticles.Section1, tbl_kbarticles.Section2, tbl_kbarticles.Section3, tbl_kbarticles.Section4, tbl_kbarticles.CategoryID, tbl_kbcategory.CategoryTitle FROM tbl_kbarticles INNER JOIN tbl_kbcategory ON tbl_kbarticles.CategoryID = tbl_kbcategory.CategoryID WHERE "
-        If intSearchUsing = 1 Then
+        If intUseKeywordArray = True Then
             For l = 0 To intKeywordArrayCount
                 colParams.Add(New SqlParameter("@Keyword" & l.ToString, strKeywordSearchArray(l)))
             Next
@@ -136,7 +139,7 @@ Public Class kb_search
             strTempSQL &= ")"
             strSQL &= strTempSQL
         End If
-        If intSearchUsing = 2 Then
+        If intUseKeywordArray = False Then
             colParams.Add(New SqlParameter("@KeywordAll", strKeyWords))
             strSQL &= "("
             For j = 1 To intNumResults
