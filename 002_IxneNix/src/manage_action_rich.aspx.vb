@@ -208,6 +208,10 @@ Public Class manage_action_rich
             blnNew = True
             If oRecordActionDetails2.GetRecordActionDetails Then
                 blnNew = False
+                If oRecordActionDetails2.ParentID <> oRecordActionDetails1.ParentID Then
+                    ' The record action does not belong to this record
+                    DenyUser()
+                End If
             End If
             oRecordActionDetails2.GetRecordActionEscalations()
             oRecordActionDetails1.DateStarted = oRecordActionDetails2.DateStarted
