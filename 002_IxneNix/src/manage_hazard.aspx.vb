@@ -347,10 +347,9 @@ Public Class manage_hazard
                             End If
                         End If
 
-                        ' A closed-notification goes out on every save where the posted status is
-                        ' 3 and the box is ticked. The box reloads its stored value, so repeated
-                        ' saves while closed send it again.
-                        If oHazardContact.ClosedNotification = True And oHazardDetails1.StatusID = 3 Then
+                        ' A closed-notification goes out on the save that sets the status to 3,
+                        ' when the box is ticked.
+                        If oHazardContact.ClosedNotification = True And oHazardDetails1.StatusID = 3 And (blnNewHazard OrElse oHazardDetails2.StatusID <> 3) Then
                             If oHazardContact.Email <> "" And oRecordTypeDetails.ClosedSubject <> "" And oRecordTypeDetails.ClosedMessage <> "" And oRecordTypeDetails.PrimaryAddress <> "" Then
                                 strEnotifyType = "Hazard - Closed Notification"
                                 strEnotifyReceipient = oHazardContact.Email

@@ -368,7 +368,7 @@ Public Class manage_incident
                         End If
 
                         'If incident "closed" notification
-                        If (oIncidentContact.ClosedNotification) And (oIncidentDetails1.StatusID = 3) Then ' status(3)
+                        If (oIncidentContact.ClosedNotification) And (oIncidentDetails1.StatusID = 3) And (blnNewIncident OrElse oIncidentDetails2.StatusID <> 3) Then ' status(3)
                             'send mail for closed notifications (only if 'closed incident' alert has been selected for this contact)
 
                             If (oIncidentContact.Email <> "") And (oRecordType.ClosedSubject <> "") And (oRecordType.ClosedMessage <> "") And (oRecordType.PrimaryAddress <> "") Then
