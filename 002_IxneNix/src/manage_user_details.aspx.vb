@@ -98,7 +98,9 @@ Public Class manage_user_details
 
         'Put user code to initialize the page here
         If Me.Page.IsPostBack = False Then
-            Dim intRecnum As Integer = CType(Request.QueryString("recnum"), Integer)
+            If Not (oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator) Then Response.Redirect("close.htm")
+            Dim intRecnum As Integer = 0
+            If IsNumeric(Request.QueryString("recnum")) Then intRecnum = CType(Request.QueryString("recnum"), Integer)
 
             If IsNumeric(intRecnum) Then
                 Dim strUsername, strPassword As String
@@ -237,12 +239,13 @@ Public Class manage_user_details
 
         oContactDetails.SiteID = intSiteID
         oContactDetails.ID = intRecnum
-        oContactDetails.Username = Me.txtUsername.Text
+        oContactDetails.Username = strUser
 
         If CDbl(Me.pwdupdate.Value) = 1 Then
-            oContactDetails.Password = Me.txtPassword.Text
+            oContactDetails.Password = strPassword
         Else
             oContactDetails.Password = Me.hdnPassword.Value
+            If strUNPWDEncryption = "1" Then oContactDetails.Password = oUtils.EncryptString(oContactDetails.Password)
         End If
 
         oContactDetails.Title = Me.txtTitle.Text
