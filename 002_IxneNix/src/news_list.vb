@@ -147,7 +147,10 @@ Public Class news_list
             End If
             If Not IsDBNull(drvResults("NewsTitle")) Then
                 strNewsTitle = CType(drvResults("NewsTitle"), String)
+                strNewsTitle = Replace(strNewsTitle, "\", "\\")
                 strNewsTitle = Replace(strNewsTitle, "'", "\'")
+                strNewsTitle = Replace(strNewsTitle, vbCr, "\r")
+                strNewsTitle = Replace(strNewsTitle, vbLf, "\n")
             End If
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intNewsID.ToString() & "', '" & strNewsTitle & "');"
             lblTemp = objArgs.Item.FindControl("startdate")
