@@ -93,7 +93,7 @@ Public Class printaction
         If strCorporateLogo1 <> "" Then
             imgCorporateLogo1.ImageUrl = strCorporateLogo1
         Else
-            imgCorporateLogo1.Enabled = False
+            imgCorporateLogo1.Visible = False
         End If
 
         ' Get Action Details

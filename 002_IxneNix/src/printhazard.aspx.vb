@@ -63,7 +63,7 @@ Public Class printhazard
 		If strCorporateLogo1 <> "" Then
 			imgCorporateLogo1.ImageUrl = strCorporateLogo1
 		Else
-			imgCorporateLogo1.Enabled = False
+			imgCorporateLogo1.Visible = False
 		End If
 
 		If intHazardID <> 0 Then

@@ -63,7 +63,7 @@ Public Class printincident
 		If strCorporateLogo1 <> "" Then
 			imgCorporateLogo1.ImageUrl = strCorporateLogo1
 		Else
-			imgCorporateLogo1.Enabled = False
+			imgCorporateLogo1.Visible = False
 		End If
 
 		If intIncidentID <> 0 Then
