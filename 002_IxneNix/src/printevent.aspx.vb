@@ -50,6 +50,7 @@ Public Class printevent
         'Open connection to the database
         objConnect.ConnectionString = strConnect
         objConnect.Open()
+        Try
 
 
         If Not Page.IsPostBack Then
@@ -118,8 +119,12 @@ Public Class printevent
 
         Page.DataBind()
 
-        objConnect.Close()
-        objConnect = Nothing
+        Finally
+            If Not objConnect Is Nothing Then
+                objConnect.Close()
+                objConnect = Nothing
+            End If
+        End Try
     End Sub
 
     Function Deny()
@@ -150,7 +155,7 @@ Public Class printevent
 
         Catch
 
-            'do Nothing
+            Throw
 
         End Try
 
@@ -179,7 +184,7 @@ Public Class printevent
 
         Catch
 
-            'do Nothing
+            Throw
 
         End Try
 
