@@ -92,7 +92,7 @@ Public Class PriorityService
 				strDataValue = CStr(drPriority("PriorityID"))
 			End If
 			If Not IsDBNull(drPriority("DisplayLabel")) Then
-				strDataText = strDataValue & " " & drPriority("DisplayLabel")
+				strDataText = strDataValue & " " & System.Security.SecurityElement.Escape(CStr(drPriority("DisplayLabel")))
 			Else
 				strDataText = strDataValue
 			End If
