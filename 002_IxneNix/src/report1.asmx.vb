@@ -46,8 +46,8 @@ Public Class Report1
 #End Region
 
     ''' <summary>
-    ''' Wraps the details of the given report id in SystemReport and ReportDetails. Only '&amp;' is
-    ''' escaped in Name and Description.
+    ''' Wraps the details of the given report id in SystemReport and ReportDetails. '&amp;', '&lt;' and '&gt;'
+    ''' are escaped in Name and Description.
     ''' </summary>
     <WebMethod()> Public Function GetReportByID(ByVal intReportID As Integer) As XmlDocument
 		Dim oReportDetails As New ReportDetails
@@ -57,14 +57,14 @@ Public Class Report1
 		
 		oReportDetails.ID = intReportID
 		oReportDetails.GetReportDetails()
-		' Replace specific characters in name: '&' => '&amp;'
-		oReportDetails.Name = Replace(oReportDetails.Name, "&", "&amp;")
-		oReportDetails.Description = Replace(oReportDetails.Description, "&", "&amp;")		
+		' Replace specific characters in name: '&' => '&amp;', '<' => '&lt;', '>' => '&gt;'
+		oReportDetails.Name = Replace(Replace(Replace(oReportDetails.Name, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
+		oReportDetails.Description = Replace(Replace(Replace(oReportDetails.Description, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")		
 		
 		strXML = "<ReportDetails><ReportID>" & oReportDetails.ID.ToString() & _
 				"</ReportID><ReportName>" & oReportDetails.Name & _
 				"</ReportName><Description>" & oReportDetails.Description & _
-				"</Description><Report><![CDATA[" & oReportDetails.Report & _
+				"</Description><Report><![CDATA[" & Replace(oReportDetails.Report, "]]>", "]]]]><![CDATA[>") & _
 				"]]></Report></ReportDetails>"
 		
 
