@@ -47,8 +47,8 @@ Public Class updatetemplate
 
 	''' <summary>
 	''' Loads the template through the DSN connection string and wraps it in UpdateTemplate and
-	''' TemplateData. TemplateName and Subject get only '&amp;' escaped. MailTo, MailCc and MailBcc
-	''' are inserted as read.
+	''' TemplateData. TemplateName, Subject, MailTo, MailCc and MailBcc get '&amp;', '&lt;' and '&gt;'
+	''' escaped.
 	''' </summary>
 	<WebMethod()> Public Function UpdateTemplate(ByVal intTemplateID As Integer) As XmlDocument
 		Dim strConnect As String = System.Configuration.ConfigurationSettings.AppSettings("DSN")
@@ -61,23 +61,27 @@ Public Class updatetemplate
 		oRUTemplateDetails.ConnectionString = strConnect
 		oRUTemplateDetails.TemplateID = intTemplateID
 		oRUTemplateDetails.GetUpdateTemplateDetails()
-		' Replace specific characters in name: '&' => '&amp;'
-		oRUTemplateDetails.TemplateName = Replace(oRUTemplateDetails.TemplateName, "&", "&amp;")
-		oRUTemplateDetails.Subject = Replace(oRUTemplateDetails.Subject, "&", "&amp;")		
+		' Replace specific characters in name: '&' => '&amp;', '<' => '&lt;', '>' => '&gt;'
+		oRUTemplateDetails.TemplateName = EscapeXml(oRUTemplateDetails.TemplateName)
+		oRUTemplateDetails.Subject = EscapeXml(oRUTemplateDetails.Subject)		
 		
 		strXML = "<TemplateData><TemplateName>" & oRUTemplateDetails.TemplateName & _
 				"</TemplateName><UpdateTypeID>" & oRUTemplateDetails.UpdateTypeID.ToString() & _
-				"</UpdateTypeID><MailTo>" & oRUTemplateDetails.MailTo & _
-				"</MailTo><MailCc>" & oRUTemplateDetails.MailCc & _
-				"</MailCc><MailBcc>" & oRUTemplateDetails.MailBcc & _
+				"</UpdateTypeID><MailTo>" & EscapeXml(oRUTemplateDetails.MailTo) & _
+				"</MailTo><MailCc>" & EscapeXml(oRUTemplateDetails.MailCc) & _
+				"</MailCc><MailBcc>" & EscapeXml(oRUTemplateDetails.MailBcc) & _
 				"</MailBcc><Subject>" & oRUTemplateDetails.Subject & _
-				"</Subject><Body><![CDATA[" & oRUTemplateDetails.Body & _
+				"</Subject><Body><![CDATA[" & Replace(oRUTemplateDetails.Body, "]]>", "]]]]><![CDATA[>") & _
 				"]]></Body><SignatureID>" & oRUTemplateDetails.SignatureID.ToString() & "</SignatureID></TemplateData>"
 
 		strXML = "<UpdateTemplate>" & strXML & "</UpdateTemplate>"
 		xmlDoc.LoadXml(strXML)
 		Return xmlDoc
 
+	End Function
+
+	Private Function EscapeXml(ByVal strValue As String) As String
+		Return Replace(Replace(Replace(strValue, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 	End Function
 
 End Class
