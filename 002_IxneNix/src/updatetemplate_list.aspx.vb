@@ -124,6 +124,7 @@ Public Class updatetemplate_list
                 strParams = dv("TemplateName")
                 ' Escaping quotes keeps the name inside the single-quoted script argument, e.g.
                 ' Site's becomes Site\'s.
+                strParams = Replace(strParams, "\", "\\")
                 strParams = Replace(strParams, "'", "\'")
             End If
 
