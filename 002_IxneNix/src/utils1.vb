@@ -173,13 +173,15 @@ Public Class utils1
             If strTempChar = "<" Then
                 If blnFirstBrokenBracketMet = True Then
                     strPlainText = strPlainText & strCodeBetweenBrokenBrackets
-                    strCodeBetweenBrokenBrackets = ""
+                    strCodeBetweenBrokenBrackets = strTempChar
                 Else
                     blnFirstBrokenBracketMet = True
                     If blnSecondBrokenBracketMet = False Then
                         strCodeBetweenBrokenBrackets = strCodeBetweenBrokenBrackets & strTempChar
                     End If
                 End If
+            ElseIf strTempChar <> ">" And blnFirstBrokenBracketMet = True Then
+                strCodeBetweenBrokenBrackets = strCodeBetweenBrokenBrackets & strTempChar
             End If
             If strTempChar = ">" Then
                 blnSecondBrokenBracketMet = True
@@ -196,9 +198,13 @@ Public Class utils1
             If blnFirstBrokenBracketMet = True And blnSecondBrokenBracketMet = True Then
                 blnFirstBrokenBracketMet = False
                 blnSecondBrokenBracketMet = False
+                strCodeBetweenBrokenBrackets = ""
 
             End If
         Next
+        If blnFirstBrokenBracketMet = True Then
+            strPlainText = strPlainText & strCodeBetweenBrokenBrackets
+        End If
 
         HTMLToPlainText = strPlainText
 
@@ -425,7 +431,7 @@ Public Class utils1
 
 
         ' Find the location of the fieldname substring in the querystring (= instr)..
-        intTempCount = InStr(UCase(strSourceString), UCase(strFieldName))
+        intTempCount = InStr(UCase("&" & Replace(strSourceString, "?", "&")), UCase("&" & strFieldName & "="))
 
         If intTempCount <> 0 Then
             ' add the position where the fieldname was found + length of fieldname + 1 for the "=" character.

@@ -120,7 +120,7 @@ Public Class utils1
             If vstrChar = "<" Then
                 If vbolTagOpen = True Then
                     vstrRetString = vstrRetString & vstrTagContents
-                    vstrTagContents = ""
+                    vstrTagContents = vstrChar
                 Else
                     vbolTagOpen = True
                     If vbolTagClose = True Then
@@ -128,6 +128,8 @@ Public Class utils1
                         vstrTagContents = vstrTagContents & vstrChar
                     End If
                 End If
+            ElseIf vstrChar <> ">" And vbolTagOpen = True Then
+                vstrTagContents = vstrTagContents & vstrChar
             End If
 
             'check for a close tag
@@ -152,11 +154,15 @@ Public Class utils1
             If vbolTagOpen = True And vbolTagClose = True Then
                 vbolTagOpen = False
                 vbolTagClose = False
+                vstrTagContents = ""
             End If
 
         Next vintCounter
 
-        ' Text after a "<" that is never closed is left out. For example, "a<b" gives "a".
+        ' Text after a "<" that is never closed is kept. For example, "a<b" stays "a<b".
+        If vbolTagOpen = True Then
+            vstrRetString = vstrRetString & vstrTagContents
+        End If
         HTMLToPlainText = vstrRetString
 
     End Function
