@@ -238,9 +238,9 @@ Public Class MailIn
         If Len(strTempFolder) <> 0 Then
             If Mid(strTempFolder, Len(strTempFolder), 1) <> "\" Then
                 strTempFolder = strTempFolder & "\"
-                ' create the temp folder just to make sure it's there
-                System.IO.Directory.CreateDirectory(strTempFolder)
             End If
+            ' create the temp folder just to make sure it's there
+            System.IO.Directory.CreateDirectory(strTempFolder)
         End If
 
         ' Set log file name and create log file
@@ -285,6 +285,7 @@ Public Class MailIn
         If Not blnProcessing Then
 
             blnProcessing = True
+            Try
 
             ' Check the log file size
             ' The log file can grow at a rapid rate if the refresh rate
@@ -299,6 +300,7 @@ Public Class MailIn
                 AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Multiple POP3 Account Processing Enabled")
                 objPOP3AccountsDataSet.Clear()
                 objPOP3AccountsDataSet = Get_POP3Accounts()
+                If objPOP3AccountsDataSet.Tables.Count = 0 Then objPOP3AccountsDataSet.Tables.Add()
                 For i = 0 To objPOP3AccountsDataSet.Tables(0).Rows.Count - 1
                     If IsDBNull(objPOP3AccountsDataSet.Tables(0).Rows(i).Item("POP3Server")) = False Then
                         strPOP3Server = CType(objPOP3AccountsDataSet.Tables(0).Rows(i).Item("POP3Server"), String)
@@ -328,7 +330,9 @@ Public Class MailIn
 
             UpdateDTStamp(1)
 
+            Finally
             blnProcessing = False
+            End Try
 
         End If
     End Function
@@ -422,6 +426,7 @@ Public Class MailIn
 
                 If strLastMessageID = strMessageID Then
                     blnNew = False
+                    blnLookForMail = False
                 Else
                     strLastMessageID = strMessageID
                 End If
@@ -450,6 +455,7 @@ Public Class MailIn
                     End Try
 
                     ' only process the mail if it was downloaded successfully
+                    Try
                     If blnDownloadSuccessful = True Then
 
                         AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Message " & strMessageID & " has been downloaded. Checking fields")
@@ -478,6 +484,10 @@ Public Class MailIn
                             Process_StandardMail(Email, strTempFolder2, strSubject, blnUndeliverable)
                         End If
                     End If
+                    Catch objException As Exception
+                        objFileStream.Close()
+                        Throw
+                    End Try
 
                     ' We must now delete the mail from the server
                     AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> About to delete the email from the POP3 server")
@@ -919,6 +929,7 @@ Public Class MailIn
 
         Catch objException As Exception
             AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Failed to load System Labels: " & objException.Source & " - " & objException.Message)
+            If Not objReader Is Nothing Then objReader.Close()
         End Try
     End Function
 
@@ -1347,11 +1358,11 @@ Public Class MailIn
         Select Case intServiceID
             Case 1
                 strSql = "UPDATE tbl_ServiceState " & _
-                        "SET MelleRio = " & "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "' " & _
+                        "SET MelleRio = " & "'" & Now.ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "' " & _
                         "WHERE RecID = 1"
             Case 2
                 strSql = "UPDATE tbl_ServiceState " & _
-                        "SET ValreRa = " & "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "' " & _
+                        "SET ValreRa = " & "'" & Now.ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "' " & _
                         "WHERE RecID = 1"
         End Select
 
