@@ -247,8 +247,8 @@ Public Class MailOut
         End If
 
         ' TempFolder is read and normalised a second time. The SMTP log path above used the first
-        ' pass; the debug log path below uses this one. The directory is created only when a
-        ' backslash had to be appended here.
+        ' pass; the debug log path below uses this one. The directory is created here whenever a
+        ' folder is set.
         strTempFolder = key.GetValue("TempFolder")          ' Get Temp Folder from Registry.
         If Len(strTempFolder) = 0 Then
         Else
@@ -257,9 +257,9 @@ Public Class MailOut
             If Mid(strTempFolder, Len(strTempFolder), 1) <> "\" Then
                 ' Last character isn't a backslash - Add one.
                 strTempFolder = strTempFolder & "\"
-                ' Create the directory if it doesn't exist
-                Directory.CreateDirectory(strTempFolder)
             End If
+            ' Create the directory if it doesn't exist
+            Directory.CreateDirectory(strTempFolder)
         End If
 
         ' Add Temp Folder to Debug Log File Name.
@@ -462,13 +462,12 @@ Public Class MailOut
                             " AND (tbl_ActionEscalations.TriggerStatus" & j.ToString & " = 0 OR tbl_ActionEscalations.TriggerStatus" & j.ToString & " IS NULL) "
 
 
-                        ' @Now is sent as text on a 12-hour clock, so the tt designator is what
-                        ' keeps afternoon apart from morning: 14:05 is sent as 02:05:00 PM.
+                        ' @Now is sent as a date and time value rather than as text.
                         ' DATEDIFF counts whole minutes, so a trigger at or before the current
                         ' minute gives a result of 0 or less and is selected.
                         sqlDsRecordActionEscalation = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL, _
                             New SqlParameter("@RecordTypeID", intRecordTypeID), _
-                            New SqlParameter("@Now", Format(Now(), "yyyy-MM-dd hh:mm:ss tt")))
+                            New SqlParameter("@Now", Now()))
 
                         'Obtain record count from RecordActions DataSet
                         lngRecordCount02 = sqlDsRecordActionEscalation.Tables(0).Rows.Count
@@ -664,7 +663,7 @@ Public Class MailOut
                             "AND (DueDateNotification = 0 OR DueDateNotification IS NULL)"
                         sqlDsHazards = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strHazardSQL, _
                             New SqlParameter("@SiteID", intSiteID), _
-                            New SqlParameter("@Now", Format(Now(), "yyyy-MM-dd hh:mm:ss tt")), _
+                            New SqlParameter("@Now", Now()), _
                             New SqlParameter("@DueDateAlert", intDueDateAlert))
 
                         'Obtain record count from Hazards DataSet
@@ -835,7 +834,7 @@ Public Class MailOut
                             "AND (DueDateNotification = 0 OR DueDateNotification IS NULL)"
                         sqlDsIncidents = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strIncidentSQL, _
                             New SqlParameter("@SiteID", intSiteID), _
-                            New SqlParameter("@Now", Format(Now(), "yyyy-MM-dd hh:mm:ss tt")), _
+                            New SqlParameter("@Now", Now()), _
                             New SqlParameter("@DueDateAlert", intDueDateAlert))
 
                         'Obtain record count from Incidents DataSet
@@ -1053,6 +1052,11 @@ Public Class MailOut
                     bolAttachments = True
                     'Set Attachment Folder Name
                     strActionAttachmentFolder = strTempFolder & GUIDGen()
+                    If strActionAttachmentFolder = strTempFolder Then
+                        ' No folder name was generated - Send without attachments.
+                        intAttachCount = 0
+                        bolAttachments = False
+                    End If
                     Try
                         'Create temp attachment directory
                         Directory.CreateDirectory(strActionAttachmentFolder)
@@ -1109,7 +1113,7 @@ Public Class MailOut
                             objEmailMessage.From.Name = GetEmailFromName("", oRecordTypeDetail.PrimaryDisplayName)
                             ' An empty or null MailTo sends the message to the ErrorEmail address
                             ' from the registry instead, with a subject prefix that marks it.
-                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) Or sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
+                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) OrElse sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
                                 strMailTo = strErrorEmail
                                 strMailSubject = "No To: Address Specified - " & strMailSubject
                             Else
@@ -1184,7 +1188,7 @@ Public Class MailOut
                             ' GetEmailFromName uses it only when the display name starts with
                             ' [OHSUSERNAME].
                             objEmailMessage.From.Name = GetEmailFromName(objIncidentDetails.Owner, oRecordTypeDetail.PrimaryDisplayName)
-                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) Or sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
+                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) OrElse sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
                                 strMailTo = strErrorEmail
                                 strMailSubject = "No To: Address Specified - " & strMailSubject
                             Else
@@ -1246,7 +1250,7 @@ Public Class MailOut
                             ' without DecodeEmailAddress.
                             objEmailMessage.From.Email = oRecordTypeDetail.PrimaryAddress
                             objEmailMessage.From.Name = GetEmailFromName("", oRecordTypeDetail.PrimaryDisplayName)
-                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) Or sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
+                            If IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("MailTo")) OrElse sqlDsAuditLog.Tables(0).Rows(i)("MailTo") = "" Then
                                 strMailTo = strErrorEmail
                                 strMailSubject = "No To: Address Specified - " & strMailSubject
                             Else
@@ -1470,6 +1474,7 @@ Public Class MailOut
 
         Catch exp As Exception
 
+            If Not sqlDr Is Nothing Then sqlDr.Close()
             WriteToLogFile(strDebugLogFileName, Now & ">> " & "Failed to load System Labels" & ": " & exp.Source & " - " & exp.Message)
             blnCriticalError = True
 
@@ -1500,7 +1505,7 @@ Public Class MailOut
         If strSQL <> "" Then
             Try
                 lngRowsAffected = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, _
-                    New SqlParameter("@Stamp", Format(Now(), "yyyy/MM/dd hh:mm:ss tt")))
+                    New SqlParameter("@Stamp", Now()))
             Catch exp As Exception
 
                 WriteToLogFile(strDebugLogFileName, Now & ">> " & "Failed to update Service Date/Time Stamp" & ": " & exp.Source & " - " & exp.Message)
@@ -1717,6 +1722,9 @@ Public Class MailOut
         Catch exp As Exception
             ' Any failure returns an empty name, which the caller treats as no attachment.
             strFileName = ""
+            If Not outFileStream Is Nothing Then outFileStream.Close()
+            If Not outFile Is Nothing Then outFile.Close()
+            If Not sqlDr Is Nothing Then sqlDr.Close()
             WriteToLogFile(strDebugLogFileName, Now & ">> " & _
                 "Failed to retrieve attachment from database" & ": " & exp.Source & " - " & exp.Message)
 
