@@ -372,6 +372,7 @@ Public Class utils1
             Return vbolRet
         End Try
 
+        Try
         strMsgString = "From: " & objMsg.From.Name & " <" & objMsg.From.Email & ">" & vbCrLf
 
         For vintCounter = 0 To objMsg.Recipients.Count - 1 Step 1
@@ -433,8 +434,10 @@ Public Class utils1
 
         End If
 
-        'Close the session
-        vobjSMTP.Disconnect()
+        Finally
+            'Close the session
+            vobjSMTP.Disconnect()
+        End Try
 
         'Kill the SMTP object
         vobjSMTP = Nothing
