@@ -102,6 +102,10 @@ Public Class HazardIncidentTests
         Assert.Equal(1, AuditCount(intID, 2, 205))
         Assert.Equal(0, AuditCount(intID, 2, 201) + AuditCount(intID, 2, 248))
         Assert.Equal(1, AuditCount(intID, 2, 241))
+        ' saving the closed incident again sends no second closed mail
+        oSite.GetPage("manage_incident.aspx?incidentid=" & intID)
+        oSite.PostBack(New Hashtable From {{"txtReferenceNum", "REF-2"}})
+        Assert.Equal(1, AuditCount(intID, 2, 241))
     End Sub
 
     <Fact>
@@ -111,9 +115,12 @@ Public Class HazardIncidentTests
         Dim strOwner As String = (1000000 + New Random().Next(1000000)).ToString
         Dim strA As String = Unique("A hazard"), strB As String = Unique("B hazard")
         CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", strA}, {"lstStatus", "4"}, {"hdnOwnerID", strOwner}})
-        CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", strB}, {"lstStatus", "7"}, {"hdnOwnerID", strOwner}})
+        ' B was due late yesterday: overdue today, though less than a day has passed
+        CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", strB}, {"lstStatus", "7"}, {"hdnOwnerID", strOwner},
+            {"txtDueDate", Today.AddDays(-1).ToString("MM/dd/yyyy") & " 11:59:00 PM"}})
         Dim strList As String = oSite.GetPage("hazards.aspx?userid=" & strOwner & "&hazardstatusid=7")
         Assert.Contains(strB, strList)
+        Assert.Contains("Overdue", strList)
         Assert.DoesNotContain(strA, strList)
         strList = oSite.GetPage("hazards.aspx?userid=" & strOwner & "&orderbyid=-4")
         Assert.True(strList.IndexOf(strA) < strList.IndexOf(strB))

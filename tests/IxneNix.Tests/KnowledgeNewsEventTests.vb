@@ -97,6 +97,8 @@ Public Class KnowledgeNewsEventTests
         Assert.DoesNotContain(strLink, Search(oSite, "missing " & strTitle, "", "2"))
         Assert.Contains(strLink, Search(oSite, "rails missing", "1,2", "2"))
         Assert.DoesNotContain(strLink, Search(oSite, strTitle, "1,3", "1"))
+        ' a doubled space adds no empty keyword that matches every article
+        Assert.DoesNotContain(strLink, Search(oSite, "zzqx  qqzz", "", "1"))
     End Sub
 
     <Fact>
