@@ -1,7 +1,11 @@
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+
+Imports VB = Microsoft.VisualBasic
 Imports System.Data.SqlClient
 Imports Microsoft.ApplicationBlocks.Data
 
-Partial Class manage_recordtype
+Partial Public Class manage_recordtype
     Inherits System.Web.UI.Page
 
 #Region " Web Form Designer Generated Control Declarations "
