@@ -39,6 +39,6 @@ ActionEscalation=1
 SMTPLog=0
 V
 [ "$1" = config ] && exit 0
-MONO_IOMAP=all mono-service -d:003_MelleRio/bin -l:"$PWD/run/.state/MelleRio.lock" MelleRio.exe
-MONO_IOMAP=all mono-service -d:004_ValreRa/bin -l:"$PWD/run/.state/ValreRa.lock" ValreRa.exe
+MONO_IOMAP=all mono-service -d:MelleRio/bin -l:"$PWD/run/.state/MelleRio.lock" MelleRio.exe
+MONO_IOMAP=all mono-service -d:ValreRa/bin -l:"$PWD/run/.state/ValreRa.lock" ValreRa.exe
 echo "services: MelleRio, ValreRa (logs in run/.state/services)"

@@ -13,7 +13,7 @@ if [ -f run/.state/fastcgi.pid ]; then kill "$(cat run/.state/fastcgi.pid)" 2>/d
 nohup mono stubs/ProductUpgrades/bin/Debug/net48/ProductUpgrades.exe http://127.0.0.1:8081/ >run/.state/upgrades.log 2>&1 &
 echo $! > run/.state/upgrades.pid
 cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe run/.state/ && cp run/fastcgi-mono-server4.exe.config run/.state/
-MONO_IOMAP=all nohup mono run/.state/fastcgi-mono-server4.exe /applications=/:"$PWD/002_IxneNix" /socket=tcp:127.0.0.1:9000 \
+MONO_IOMAP=all nohup mono run/.state/fastcgi-mono-server4.exe /applications=/:"$PWD/IxneNix" /socket=tcp:127.0.0.1:9000 \
     >run/.state/fastcgi.log 2>&1 &
 echo $! > run/.state/fastcgi.pid
 nginx -p "$PWD/" -c run/nginx.conf </dev/null >run/.state/nginx-start.log 2>&1

@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts the SQL Server stand-in (stubs/SqlServer) on 127.0.0.1:1433 in the background; its data
-# lives in stubs/SqlServer/data, and a missing database is created from 002_IxneNix/sql/schema.sql.
+# lives in stubs/SqlServer/data, and a missing database is created from IxneNix/sql/schema.sql.
 # run/sqlserver.sh stop ends it; run/sqlserver.sh reset starts it on a fresh database.
 cd "$(dirname "$0")/.."
 mkdir -p run/.state

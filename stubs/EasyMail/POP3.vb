@@ -1,5 +1,5 @@
 ' Stand-in for the commercial Quiksoft.EasyMail POP3 component: only the members that
-' 003_MelleRio (MailIn.vb) calls. MailKit's Pop3Client does the work.
+' MelleRio (MailIn.vb) calls. MailKit's Pop3Client does the work.
 Imports MailKit.Net.Pop3
 
 Namespace POP3

@@ -1,5 +1,5 @@
 ' Stand-in for the commercial Quiksoft.EasyMail Parse component: only the members that
-' 003_MelleRio (MailIn.vb) calls. MimeKit parses the message.
+' MelleRio (MailIn.vb) calls. MimeKit parses the message.
 
 Namespace Parse
 

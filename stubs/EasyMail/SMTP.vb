@@ -1,5 +1,5 @@
 ' Stand-in for the commercial Quiksoft.EasyMail SMTP component: only the members that
-' 004_ValreRa (mailout.vb, utils1.vb) calls. MailKit's SmtpClient does the sending.
+' ValreRa (mailout.vb, utils1.vb) calls. MailKit's SmtpClient does the sending.
 Imports MailKit.Net.Smtp
 
 Namespace SMTP

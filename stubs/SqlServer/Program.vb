@@ -10,7 +10,7 @@ Public Module Settings
     Sub Load(args As String())
         Dim root = RepoRoot()
         DataDir = If(Environment.GetEnvironmentVariable("SQLSERVER_DATA"), Path.Combine(root, "stubs", "SqlServer", "data"))
-        Schema = If(Environment.GetEnvironmentVariable("SQLSERVER_SCHEMA"), Path.Combine(root, "002_IxneNix", "sql", "schema.sql"))
+        Schema = If(Environment.GetEnvironmentVariable("SQLSERVER_SCHEMA"), Path.Combine(root, "IxneNix", "sql", "schema.sql"))
         Dim p = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
         If p IsNot Nothing Then Port = CInt(p)
         Dim df = Environment.GetEnvironmentVariable("SQLSERVER_DATEFORMAT")
@@ -31,12 +31,12 @@ Public Module Settings
         DataDir = Path.GetFullPath(DataDir) : Schema = Path.GetFullPath(Schema)
     End Sub
 
-    ' The folder holding 002_IxneNix, above the working directory or the program
+    ' The folder holding IxneNix, above the working directory or the program
     Function RepoRoot() As String
         For Each start In {Directory.GetCurrentDirectory(), AppContext.BaseDirectory}
             Dim d = New DirectoryInfo(start)
             While d IsNot Nothing
-                If Directory.Exists(Path.Combine(d.FullName, "002_IxneNix")) Then Return d.FullName
+                If Directory.Exists(Path.Combine(d.FullName, "IxneNix")) Then Return d.FullName
                 d = d.Parent
             End While
         Next

@@ -30,7 +30,7 @@ Public Class SiteTests
 
     <Fact>
     Public Sub SetSiteRewritesTheSiteSettings()
-        Dim strConfig As String = Path.Combine(Site.RepositoryRoot, "002_IxneNix/Web.config")
+        Dim strConfig As String = Path.Combine(Site.RepositoryRoot, "IxneNix/Web.config")
         Dim strHeld As String = File.ReadAllText(strConfig)
         Try
             Dim oSite As New Site
