@@ -44,7 +44,7 @@ Public Class HotNews
 
     Public Function Show_HotNews(ByVal intRecordTypeID As Integer)
 
-        Dim dsPass As DataSet
+        Dim dsHotNews As DataSet
         Dim sEDate As String
         Dim strSDate As String
 
@@ -59,15 +59,15 @@ Public Class HotNews
 
         strSQL = "SELECT tbl_HotNews.NewsID, tbl_HotNews.NewsTitle, tbl_HotNews.CategoryID, tbl_HotNews.NewsStartDate, tbl_HotNews.NewsEndDate, tbl_HotNews.NewsItem, tbl_HotNews.NewsPublish, tbl_HotNewsCategories.CategoryTitle FROM tbl_HotNews LEFT OUTER JOIN tbl_HotNewsCategories ON tbl_HotNews.CategoryID = tbl_HotNewsCategories.CategoryID WHERE (DateDiff(d,NewsStartDate,'" & sEDate & "') >= 0 And DateDiff(d,NewsEndDate,'" & sEDate & "') <= 0) AND (select RecordTypeID from tbl_HotNewsPublishing where NewsID = tbl_HotNews.NewsID and RecordTypeID = " & intRecordTypeID.ToString & ") = " & intRecordTypeID.ToString & " AND (NewsPublish = 1) Order By NewsStartDate, NewsID DESC"
 
-        dsPass = New DataSet
+        dsHotNews = New DataSet
 
-        dsPass = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        dsHotNews = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
 
-        dgHotNews.DataSource = dsPass.Tables(0).DefaultView
+        dgHotNews.DataSource = dsHotNews.Tables(0).DefaultView
         dgHotNews.DataBind()
 
-        dsPass.Dispose()
-        dsPass = Nothing
+        dsHotNews.Dispose()
+        dsHotNews = Nothing
 
     End Function
 

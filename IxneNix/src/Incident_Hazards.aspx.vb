@@ -79,17 +79,17 @@ Public Class Incident_Hazards
 
     Public Function Show_Hazards(ByVal intIncidentID As Integer)
 
-        Dim dsPass As DataSet
+        Dim dsHazards As DataSet
 
         strSQL = "SELECT tbl_IncidentHazards.IncidentID, tbl_IncidentHazards.SiteID, tbl_IncidentHazards.HazardID, " _
         & "(select DateEntered from tbl_Hazards where HazardID = tbl_IncidentHazards.HazardID AND SiteID = tbl_IncidentHazards.SiteID) " _
         & "AS DateEntered FROM tbl_IncidentHazards WHERE IncidentID = " _
         & intIncidentID.ToString & " ORDER BY HazardID"
 
-        dsPass = New DataSet
+        dsHazards = New DataSet
 
-        dsPass = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
-        dgHazards.DataSource = dsPass.Tables(0).DefaultView
+        dsHazards = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        dgHazards.DataSource = dsHazards.Tables(0).DefaultView
         dgHazards.DataBind()
 
     End Function

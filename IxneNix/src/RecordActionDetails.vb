@@ -647,7 +647,7 @@ Public Class RecordActionDetails
 
     Public Function GetRecordActionDetails() As Boolean
 
-        Dim drPolicies As SqlDataReader
+        Dim drAction As SqlDataReader
         Dim strSQL As String
         Dim blnResult As Boolean
 
@@ -680,74 +680,74 @@ Public Class RecordActionDetails
 
         ' SqlHelper opens its own connection for this reader. Closing the reader at the end of the
         ' method releases that connection.
-        drPolicies = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drAction = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' Only the first returned row is read. When no row matches, the method returns False and
         ' every field keeps the value it had before the call.
-        If drPolicies.Read() Then
+        If drAction.Read() Then
 
             'Indicate that a record was found
             blnResult = True
 
-            If Not (IsDBNull(drPolicies.Item("ParentID"))) Then
+            If Not (IsDBNull(drAction.Item("ParentID"))) Then
                 ' Item returns Object, and this assignment relies on implicit conversion to Int32.
                 ' A value that cannot convert throws InvalidCastException. A NULL becomes 0, and
                 ' the Set methods write 0 back rather than NULL.
-                intParentID = drPolicies.Item("ParentID")
+                intParentID = drAction.Item("ParentID")
             Else
                 intParentID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ParentTypeID"))) Then
-                intParentTypeID = drPolicies.Item("ParentTypeID")
+            If Not (IsDBNull(drAction.Item("ParentTypeID"))) Then
+                intParentTypeID = drAction.Item("ParentTypeID")
             Else
                 intParentTypeID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("SiteID"))) Then
-                intSiteID = drPolicies.Item("SiteID")
+            If Not (IsDBNull(drAction.Item("SiteID"))) Then
+                intSiteID = drAction.Item("SiteID")
             Else
                 intSiteID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ActionTypeID"))) Then
-                intActionTypeID = drPolicies.Item("ActionTypeID")
+            If Not (IsDBNull(drAction.Item("ActionTypeID"))) Then
+                intActionTypeID = drAction.Item("ActionTypeID")
             Else
                 intActionTypeID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ActionCustom1ID"))) Then
-                intActionCustom1ID = drPolicies.Item("ActionCustom1ID")
+            If Not (IsDBNull(drAction.Item("ActionCustom1ID"))) Then
+                intActionCustom1ID = drAction.Item("ActionCustom1ID")
             Else
                 intActionCustom1ID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ActionCustom2ID"))) Then
-                intActionCustom2ID = drPolicies.Item("ActionCustom2ID")
+            If Not (IsDBNull(drAction.Item("ActionCustom2ID"))) Then
+                intActionCustom2ID = drAction.Item("ActionCustom2ID")
             Else
                 intActionCustom2ID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ActionCustom3ID"))) Then
-                intActionCustom3ID = drPolicies.Item("ActionCustom3ID")
+            If Not (IsDBNull(drAction.Item("ActionCustom3ID"))) Then
+                intActionCustom3ID = drAction.Item("ActionCustom3ID")
             Else
                 intActionCustom3ID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("ActionStatusID"))) Then
-                intActionStatusID = drPolicies.Item("ActionStatusID")
+            If Not (IsDBNull(drAction.Item("ActionStatusID"))) Then
+                intActionStatusID = drAction.Item("ActionStatusID")
             Else
                 intActionStatusID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("PercentComplete"))) Then
-                intPercentComplete = drPolicies.Item("PercentComplete")
+            If Not (IsDBNull(drAction.Item("PercentComplete"))) Then
+                intPercentComplete = drAction.Item("PercentComplete")
             Else
                 intPercentComplete = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("RiskID"))) Then
-                intRiskID = drPolicies.Item("RiskID")
+            If Not (IsDBNull(drAction.Item("RiskID"))) Then
+                intRiskID = drAction.Item("RiskID")
             Else
                 intRiskID = 0
             End If
@@ -755,83 +755,83 @@ Public Class RecordActionDetails
             ' Concatenating with "" turns DBNull into an empty string. After a successful read
             ' these fields are never Nothing, so GenerateAuditLogs treats a NULL and an empty
             ' value as equal.
-            strActionTitle = "" & drPolicies.Item("ActionTitle")
-            strActionDescription = "" & drPolicies.Item("ActionDescription")
-            strNotes = "" & drPolicies.Item("Notes")
-            strResolution = "" & drPolicies.Item("Resolution")
+            strActionTitle = "" & drAction.Item("ActionTitle")
+            strActionDescription = "" & drAction.Item("ActionDescription")
+            strNotes = "" & drAction.Item("Notes")
+            strResolution = "" & drAction.Item("Resolution")
 
             'Use the LoggedByID to get the user name from the Contacts table
-            If Not (IsDBNull(drPolicies.Item("LoggedByID"))) Then
+            If Not (IsDBNull(drAction.Item("LoggedByID"))) Then
                 ' When LoggedByID is NULL, none of the four user fields is assigned, so they keep
                 ' their previous values. After Clear those values are 0 and empty strings.
-                intLoggedByID = drPolicies.Item("LoggedByID")
-                strOHSUserFirstName = "" & drPolicies.Item("OHSFirstName")
-                strOHSUserLastName = "" & drPolicies.Item("OHSLastName")
+                intLoggedByID = drAction.Item("LoggedByID")
+                strOHSUserFirstName = "" & drAction.Item("OHSFirstName")
+                strOHSUserLastName = "" & drAction.Item("OHSLastName")
                 ' When both names are empty, this produces a single space rather than an empty
                 ' string.
                 strOHSUserFullName = strOHSUserFirstName & " " & strOHSUserLastName
             End If
 
-            If Not (IsDBNull(drPolicies.Item("DateEntered"))) Then
+            If Not (IsDBNull(drAction.Item("DateEntered"))) Then
                 ' A NULL date becomes Date.MinValue, which the Set methods turn back into NULL.
-                datDateEntered = drPolicies.Item("DateEntered")
+                datDateEntered = drAction.Item("DateEntered")
             Else
                 datDateEntered = Nothing
             End If
 
-            If Not (IsDBNull(drPolicies.Item("LastUpdated"))) Then
-                datLastUpdated = drPolicies.Item("LastUpdated")
+            If Not (IsDBNull(drAction.Item("LastUpdated"))) Then
+                datLastUpdated = drAction.Item("LastUpdated")
             Else
                 datLastUpdated = Nothing
             End If
 
-            If Not (IsDBNull(drPolicies.Item("DateStarted"))) Then
-                datDateStarted = drPolicies.Item("DateStarted")
+            If Not (IsDBNull(drAction.Item("DateStarted"))) Then
+                datDateStarted = drAction.Item("DateStarted")
             Else
                 datDateStarted = Nothing
             End If
 
-            If Not (IsDBNull(drPolicies.Item("DueDate"))) Then
-                datDueDate = drPolicies.Item("DueDate")
+            If Not (IsDBNull(drAction.Item("DueDate"))) Then
+                datDueDate = drAction.Item("DueDate")
             Else
                 datDueDate = Nothing
             End If
 
-            If Not (IsDBNull(drPolicies.Item("DateCompleted"))) Then
-                datDateCompleted = drPolicies.Item("DateCompleted")
+            If Not (IsDBNull(drAction.Item("DateCompleted"))) Then
+                datDateCompleted = drAction.Item("DateCompleted")
             Else
                 datDateCompleted = Nothing
             End If
 
-            If Not (IsDBNull(drPolicies.Item("SysReplication"))) Then
-                intSysReplication = drPolicies.Item("SysReplication")
+            If Not (IsDBNull(drAction.Item("SysReplication"))) Then
+                intSysReplication = drAction.Item("SysReplication")
             Else
                 intSysReplication = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("AssignedToCompanyID"))) Then
-                intAssignedToCompanyID = drPolicies.Item("AssignedToCompanyID")
+            If Not (IsDBNull(drAction.Item("AssignedToCompanyID"))) Then
+                intAssignedToCompanyID = drAction.Item("AssignedToCompanyID")
             Else
                 intAssignedToCompanyID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("AssignedToContactID"))) Then
-                intAssignedToContactID = drPolicies.Item("AssignedToContactID")
+            If Not (IsDBNull(drAction.Item("AssignedToContactID"))) Then
+                intAssignedToContactID = drAction.Item("AssignedToContactID")
             Else
                 intAssignedToContactID = 0
             End If
 
-            strActionType = "" & drPolicies.Item("ActionType")
-            strActionCustom1 = "" & drPolicies.Item("ActionCustom1")
-            strActionCustom2 = "" & drPolicies.Item("ActionCustom2")
-            strActionCustom3 = "" & drPolicies.Item("ActionCustom3")
-            strActionStatus = "" & drPolicies.Item("ActionStatus")
-            strRisk = "" & drPolicies.Item("Risk")
+            strActionType = "" & drAction.Item("ActionType")
+            strActionCustom1 = "" & drAction.Item("ActionCustom1")
+            strActionCustom2 = "" & drAction.Item("ActionCustom2")
+            strActionCustom3 = "" & drAction.Item("ActionCustom3")
+            strActionStatus = "" & drAction.Item("ActionStatus")
+            strRisk = "" & drAction.Item("Risk")
 
-            If Not (IsDBNull(drPolicies.Item("ActionCheck1"))) Then
+            If Not (IsDBNull(drAction.Item("ActionCheck1"))) Then
                 ' The bit column arrives as a Boolean. NULL is read as False, so the next save
                 ' stores 0 where NULL was.
-                If drPolicies.Item("ActionCheck1") = True Then
+                If drAction.Item("ActionCheck1") = True Then
                     blnActionCheck1 = True
                 Else
                     blnActionCheck1 = False
@@ -840,22 +840,22 @@ Public Class RecordActionDetails
                 blnActionCheck1 = False
             End If
 
-            strAssignedToCompanyName = "" & drPolicies.Item("AssignedToCompanyName")
-            strAssignedToFirstName = "" & drPolicies.Item("AssignedToFirstName")
-            strAssignedToLastName = "" & drPolicies.Item("AssignedToLastName")
-            strAssignedToEmail = "" & drPolicies.Item("AssignedToEmail")
-            strAssignedToUsername = "" & drPolicies.Item("AssignedToUsername")
-            strAssignedToPhone = "" & drPolicies.Item("AssignedToPhone")
-            strAssignedToDivision = "" & drPolicies.Item("AssignedToDivision")
-            strAssignedToDepartment = "" & drPolicies.Item("AssignedToDepartment")
-            strAssignedToLocation = "" & drPolicies.Item("AssignedToLocation")
-            strAssignedToComputer = "" & drPolicies.Item("AssignedToComputer")
+            strAssignedToCompanyName = "" & drAction.Item("AssignedToCompanyName")
+            strAssignedToFirstName = "" & drAction.Item("AssignedToFirstName")
+            strAssignedToLastName = "" & drAction.Item("AssignedToLastName")
+            strAssignedToEmail = "" & drAction.Item("AssignedToEmail")
+            strAssignedToUsername = "" & drAction.Item("AssignedToUsername")
+            strAssignedToPhone = "" & drAction.Item("AssignedToPhone")
+            strAssignedToDivision = "" & drAction.Item("AssignedToDivision")
+            strAssignedToDepartment = "" & drAction.Item("AssignedToDepartment")
+            strAssignedToLocation = "" & drAction.Item("AssignedToLocation")
+            strAssignedToComputer = "" & drAction.Item("AssignedToComputer")
 
         End If
 
         ' Close the DataReader
-        drPolicies.Close()
-        drPolicies = Nothing
+        drAction.Close()
+        drAction = Nothing
 
         Return blnResult
 
@@ -871,7 +871,7 @@ Public Class RecordActionDetails
         Dim blnResult As Boolean
         Dim blnNew As Boolean
 
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strSQL As String
 
         Dim intRecCount As Int32
@@ -896,11 +896,11 @@ Public Class RecordActionDetails
         "WHERE RecordActionID = " & intRecordActionID.ToString()
         ' The existence check and the write below use separate connections with no transaction.
         ' The insert-or-update choice reflects the table only as it stood when this query ran.
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
         intRecCount = 0
 
-        If drPay.Read() Then
-            intRecCount = drPay.Item("NumRec")
+        If drResult.Read() Then
+            intRecCount = drResult.Item("NumRec")
         End If
 
         ' COUNT always returns exactly one row. Any non-zero count, including more than one
@@ -908,8 +908,8 @@ Public Class RecordActionDetails
         If intRecCount <> 0 Then blnNew = False
 
         'Close the DataReader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         ' INSERT -------------------------------------------------------------------------------------------
 
@@ -1096,7 +1096,7 @@ Public Class RecordActionDetails
     ''' </summary>
     Public Function GetRecordActionEscalations() As Boolean
 
-        Dim drPolicies As SqlDataReader
+        Dim drAction As SqlDataReader
         Dim strSQL As String
         Dim blnResult As Boolean
 
@@ -1108,93 +1108,93 @@ Public Class RecordActionDetails
                  "FROM tbl_ActionEscalations " & _
                  "WHERE RecordActionID = " & intRecordActionID.ToString
 
-        drPolicies = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drAction = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
-        If drPolicies.Read() Then
+        If drAction.Read() Then
 
             'Indicate that a record was found
             blnResult = True
 
-            If Not (IsDBNull(drPolicies.Item("SiteID"))) Then
-                intSiteID = drPolicies.Item("SiteID")
+            If Not (IsDBNull(drAction.Item("SiteID"))) Then
+                intSiteID = drAction.Item("SiteID")
             Else
                 intSiteID = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("SysReplication"))) Then
-                intSysReplication = drPolicies.Item("SysReplication")
+            If Not (IsDBNull(drAction.Item("SysReplication"))) Then
+                intSysReplication = drAction.Item("SysReplication")
             Else
                 intSysReplication = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("Trigger1"))) Then
-                datTrigger1 = drPolicies.Item("Trigger1")
+            If Not (IsDBNull(drAction.Item("Trigger1"))) Then
+                datTrigger1 = drAction.Item("Trigger1")
             Else
                 datTrigger1 = Nothing
             End If
 
             ' Concatenating with "" turns a NULL recipient list into an empty string, so NULL and
             ' empty compare equal when audit entries are generated.
-            strRecipients1 = "" & drPolicies.Item("Recipients1")
+            strRecipients1 = "" & drAction.Item("Recipients1")
 
-            If Not (IsDBNull(drPolicies.Item("TriggerStatus1"))) Then
-                intTriggerStatus1 = drPolicies.Item("TriggerStatus1")
+            If Not (IsDBNull(drAction.Item("TriggerStatus1"))) Then
+                intTriggerStatus1 = drAction.Item("TriggerStatus1")
             Else
                 intTriggerStatus1 = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("Trigger2"))) Then
-                datTrigger2 = drPolicies.Item("Trigger2")
+            If Not (IsDBNull(drAction.Item("Trigger2"))) Then
+                datTrigger2 = drAction.Item("Trigger2")
             Else
                 datTrigger2 = Nothing
             End If
 
-            strRecipients2 = "" & drPolicies.Item("Recipients2")
+            strRecipients2 = "" & drAction.Item("Recipients2")
 
-            If Not (IsDBNull(drPolicies.Item("TriggerStatus2"))) Then
-                intTriggerStatus2 = drPolicies.Item("TriggerStatus2")
+            If Not (IsDBNull(drAction.Item("TriggerStatus2"))) Then
+                intTriggerStatus2 = drAction.Item("TriggerStatus2")
             Else
                 intTriggerStatus2 = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("Trigger3"))) Then
-                datTrigger3 = drPolicies.Item("Trigger3")
+            If Not (IsDBNull(drAction.Item("Trigger3"))) Then
+                datTrigger3 = drAction.Item("Trigger3")
             Else
                 datTrigger3 = Nothing
             End If
 
-            strRecipients3 = "" & drPolicies.Item("Recipients3")
+            strRecipients3 = "" & drAction.Item("Recipients3")
 
-            If Not (IsDBNull(drPolicies.Item("TriggerStatus3"))) Then
-                intTriggerStatus3 = drPolicies.Item("TriggerStatus3")
+            If Not (IsDBNull(drAction.Item("TriggerStatus3"))) Then
+                intTriggerStatus3 = drAction.Item("TriggerStatus3")
             Else
                 intTriggerStatus3 = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("Trigger4"))) Then
-                datTrigger4 = drPolicies.Item("Trigger4")
+            If Not (IsDBNull(drAction.Item("Trigger4"))) Then
+                datTrigger4 = drAction.Item("Trigger4")
             Else
                 datTrigger4 = Nothing
             End If
 
-            strRecipients4 = "" & drPolicies.Item("Recipients4")
+            strRecipients4 = "" & drAction.Item("Recipients4")
 
-            If Not (IsDBNull(drPolicies.Item("TriggerStatus4"))) Then
-                intTriggerStatus4 = drPolicies.Item("TriggerStatus4")
+            If Not (IsDBNull(drAction.Item("TriggerStatus4"))) Then
+                intTriggerStatus4 = drAction.Item("TriggerStatus4")
             Else
                 intTriggerStatus4 = 0
             End If
 
-            If Not (IsDBNull(drPolicies.Item("Trigger5"))) Then
-                datTrigger5 = drPolicies.Item("Trigger5")
+            If Not (IsDBNull(drAction.Item("Trigger5"))) Then
+                datTrigger5 = drAction.Item("Trigger5")
             Else
                 datTrigger5 = Nothing
             End If
 
-            strRecipients5 = "" & drPolicies.Item("Recipients5")
+            strRecipients5 = "" & drAction.Item("Recipients5")
 
-            If Not (IsDBNull(drPolicies.Item("TriggerStatus5"))) Then
-                intTriggerStatus5 = drPolicies.Item("TriggerStatus5")
+            If Not (IsDBNull(drAction.Item("TriggerStatus5"))) Then
+                intTriggerStatus5 = drAction.Item("TriggerStatus5")
             Else
                 intTriggerStatus5 = 0
             End If
@@ -1202,8 +1202,8 @@ Public Class RecordActionDetails
         End If
 
         ' Close the DataReader
-        drPolicies.Close()
-        drPolicies = Nothing
+        drAction.Close()
+        drAction = Nothing
 
         Return blnResult
 
@@ -1219,7 +1219,7 @@ Public Class RecordActionDetails
         Dim blnResult As Boolean
         Dim blnNew As Boolean
 
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strSQL As String
 
         Dim intRecCount As Int32
@@ -1240,18 +1240,18 @@ Public Class RecordActionDetails
         ' CHECK TO SEE IF RECORD EXISTS IN ESCALATIONS TABLE
         strSQL = "SELECT COUNT(RecordActionID) AS NumRec FROM tbl_ActionEscalations " & _
         "WHERE RecordActionID = " & intRecordActionID.ToString()
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
         intRecCount = 0
 
-        If drPay.Read() Then
-            intRecCount = drPay.Item("NumRec")
+        If drResult.Read() Then
+            intRecCount = drResult.Item("NumRec")
         End If
 
         If intRecCount <> 0 Then blnNew = False
 
         'Close the DataReader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         ' INSERT -------------------------------------------------------------------------------------------
 
@@ -1430,7 +1430,7 @@ Public Class RecordActionDetails
     Public Function GetActionType(intKeyID As Int32)
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1438,16 +1438,16 @@ Public Class RecordActionDetails
 
         ' Look up the action type name for the key
         strSQL = "SELECT ActionType FROM tbl_ActionTypes WHERE ActionTypeID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("ActionType")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("ActionType")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 
@@ -1460,7 +1460,7 @@ Public Class RecordActionDetails
     Public Function GetStatus(intKeyID As Int32)
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1468,16 +1468,16 @@ Public Class RecordActionDetails
 
         ' Look up the action status name for the key
         strSQL = "SELECT ActionStatus FROM tbl_ActionStatus WHERE ActionStatusID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("ActionStatus")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("ActionStatus")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 
@@ -1489,7 +1489,7 @@ Public Class RecordActionDetails
     Public Function GetRisk(intKeyID As Int32)
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1497,16 +1497,16 @@ Public Class RecordActionDetails
 
         ' Look up the risk name for the key
         strSQL = "SELECT Risk FROM tbl_ActionRisk WHERE RiskID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("Risk")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("Risk")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 
@@ -1519,7 +1519,7 @@ Public Class RecordActionDetails
     Public Function GetCustom1(intKeyID As Int32) As String
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1527,16 +1527,16 @@ Public Class RecordActionDetails
 
         ' Look up the custom 1 name for the key
         strSQL = "SELECT ActionCustom1 FROM tbl_ActionCustom1 WHERE ActionCustom1ID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("ActionCustom1")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("ActionCustom1")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 
@@ -1545,7 +1545,7 @@ Public Class RecordActionDetails
     Public Function GetCustom2(intKeyID As Int32) As String
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1553,16 +1553,16 @@ Public Class RecordActionDetails
 
         ' Look up the custom 2 name for the key
         strSQL = "SELECT ActionCustom2 FROM tbl_ActionCustom2 WHERE ActionCustom2ID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("ActionCustom2")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("ActionCustom2")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 
@@ -1571,7 +1571,7 @@ Public Class RecordActionDetails
     Public Function GetCustom3(intKeyID As Int32) As String
 
         Dim strSQL As String
-        Dim drPay As SqlDataReader
+        Dim drResult As SqlDataReader
         Dim strResult As String
 
         ' Set up the Default Value
@@ -1579,16 +1579,16 @@ Public Class RecordActionDetails
 
         ' Look up the custom 3 name for the key
         strSQL = "SELECT ActionCustom3 FROM tbl_ActionCustom3 WHERE ActionCustom3ID = " & intKeyID.ToString
-        drPay = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
+        drResult = SqlHelper.ExecuteReader(strConnectionString, CommandType.Text, strSQL)
 
         ' If the record is read, get the column info and return the string value.
-        If drPay.Read Then
-            strResult = "" & drPay.Item("ActionCustom3")
+        If drResult.Read Then
+            strResult = "" & drResult.Item("ActionCustom3")
         End If
 
         ' Close the Data Reader
-        drPay.Close()
-        drPay = Nothing
+        drResult.Close()
+        drResult = Nothing
 
         Return strResult
 

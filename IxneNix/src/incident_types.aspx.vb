@@ -54,7 +54,7 @@ Public Class incident_types
     End Sub
 
     Public Function Set_IncidentTypes(ByVal intIncidentID As Integer)
-        Dim dsPass As DataSet
+        Dim dsIncidentTypes As DataSet
 
         strSQL = "SELECT IncidentTypeID, IncidentID, DateEntered, LastUpdated, 'Environmental Damage' AS IncidentType, 5 AS TypeID FROM tbl_IncidentType_EnvironmentalDamage WHERE IncidentID = " & intIncidentID.ToString & _
          " UNION SELECT IncidentTypeID, IncidentID, DateEntered, LastUpdated, 'Near Miss' AS IncidentType, 1 AS TypeID FROM tbl_IncidentType_NearMiss WHERE IncidentID = " & intIncidentID.ToString & _
@@ -63,14 +63,14 @@ Public Class incident_types
          " UNION SELECT IncidentTypeID, IncidentID, DateEntered, LastUpdated, 'Injury Illness' AS IncidentType, 2 AS TypeID FROM tbl_IncidentType_InjuryIllness WHERE IncidentID = " & intIncidentID.ToString
 
 
-        dsPass = New DataSet
+        dsIncidentTypes = New DataSet
 
-        dsPass = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
-        dgIncidentTypes.DataSource = dsPass.Tables(0).DefaultView
+        dsIncidentTypes = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        dgIncidentTypes.DataSource = dsIncidentTypes.Tables(0).DefaultView
         dgIncidentTypes.DataBind()
 
-        dsPass.Dispose()
-        dsPass = Nothing
+        dsIncidentTypes.Dispose()
+        dsIncidentTypes = Nothing
     End Function
     Public Sub CheckIncidentType(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
         'Checks the dgIncidentTypes datagrid for bound items (records) and formats the

@@ -237,10 +237,10 @@ lblCustLabel3.Text = "Owner"
     Public Function Set_Category(ByVal intListValue As Integer)
         Dim hshItem As Integer
         strSQL = "SELECT CategoryID, CategoryTitle From tbl_EventCategories ORDER BY CategoryTitle"
-        Dim dsSurvey As New DataSet
-        dsSurvey = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
+        Dim dsCategories As New DataSet
+        dsCategories = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strSQL)
 
-        lstCategory.DataSource = dsSurvey.Tables(0).DefaultView
+        lstCategory.DataSource = dsCategories.Tables(0).DefaultView
         lstCategory.DataValueField = "CategoryID"
         lstCategory.DataTextField = "CategoryTitle"
         lstCategory.DataBind()
@@ -254,8 +254,8 @@ lblCustLabel3.Text = "Owner"
         End If
 
 
-        dsSurvey.Dispose()
-        dsSurvey = Nothing
+        dsCategories.Dispose()
+        dsCategories = Nothing
 
     End Function
 
