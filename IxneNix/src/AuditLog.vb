@@ -278,12 +278,12 @@ Public Class AuditLog
     ByVal intIsUnRead As Integer) As Integer
 
         Dim intCount As Integer
-        Dim STind As SystemTools
-        STind = New SystemTools()
-        STind.ConnectionString = _strConnectionString
+        Dim oSystemTools As SystemTools
+        oSystemTools = New SystemTools()
+        oSystemTools.ConnectionString = _strConnectionString
 
         ' The key is fetched before the insert so it can be both stored in the row and returned.
-        Dim intNewActionCount As Integer = STind.Get_NewRecordAction()
+        Dim intNewActionCount As Integer = oSystemTools.Get_NewRecordAction()
         Dim intReplication As Integer = 2 ^ intSiteID
 
         ' Anything IsDate rejects, including Nothing or an empty string, is replaced with the

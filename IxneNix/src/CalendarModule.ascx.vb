@@ -792,9 +792,7 @@ Public MustInherit Class CalendarModule
         Dim arrDisplayLabels(6, 2) As String
         Dim ds As DataSet
         Dim objParams() As SqlClient.SqlParameter
-        Dim strNewSortBy
         Dim intCont As Integer
-        Dim intCont2
         Dim intMid As Integer
 
         Dim strHiddenField As String
@@ -802,7 +800,7 @@ Public MustInherit Class CalendarModule
         Dim strSortValue As String
         Dim strFormSortValue As String
         Dim i As Integer
-        Dim strDateName As String
+        Dim strSortArrow As String
         Dim arrUpDown(6) As String
 
         Dim strCriteria As String
@@ -841,18 +839,18 @@ Public MustInherit Class CalendarModule
             If intCont = Math.Abs(SortBy) Then
                 intMid = SortBy * -1
                 If SortBy < 1 Then
-                    strDateName = "<img src=""images/descending.gif"">"
+                    strSortArrow = "<img src=""images/descending.gif"">"
                 Else
-                    strDateName = "<img src=""images/ascending.gif"">"
+                    strSortArrow = "<img src=""images/ascending.gif"">"
                 End If
             Else
                 intMid = intCont
-                strDateName = ""
+                strSortArrow = ""
             End If
             arrDisplayLabels(intCont, 1) = CStr(intMid)
             arrDisplayLabels(intCont, 2) = strSortValue
 
-            arrUpDown(intCont) = strDateName
+            arrUpDown(intCont) = strSortArrow
         Next
 
         'Add hidden field to the text value for sorting within grid
@@ -889,7 +887,7 @@ Public MustInherit Class CalendarModule
     End Sub
 
     Public Function DoPaging()
-        Dim intCont As Integer, intCont2
+        Dim intCont As Integer
         Dim strSortValue As String
         Dim strFormSortValue As String
         Dim strHiddenField

@@ -58,23 +58,23 @@ Public Class DateFormat
 
         Dim strParts(3) As String
         ' Parts are numbered 1 to 3, and element 0 is not used.
-        Dim dtNo As Integer = 1
+        Dim intPart As Integer = 1
         strParts(1) = "" : strParts(2) = "" : strParts(3) = ""
         Dim strTest As String = "" : Dim strAdd As String = ""
         Dim strContinued As String = ""
 
         '   Breakdown the string into its component parts
-        Dim dtno1 As Integer : For dtno1 = 1 To Len(strFormDate)
-            strTest = Mid(strFormDate, dtno1, 1)
+        Dim intPos As Integer : For intPos = 1 To Len(strFormDate)
+            strTest = Mid(strFormDate, intPos, 1)
             ' Digits build up the current part. Each non-digit moves on to the next part, so two
             ' separators in a row leave a part empty.
-            If IsNumeric(strTest) = True And dtNo < 4 Then
-                strParts(dtNo) = strParts(dtNo) & strTest
+            If IsNumeric(strTest) = True And intPart < 4 Then
+                strParts(intPart) = strParts(intPart) & strTest
             Else
                 ' The separator after the third part and every later character go to strAdd. With
                 ' dd/mm/yyyy hh:mm, strAdd becomes " hh:mm".
-                If dtNo >= 3 Then strAdd = strAdd & strTest
-                dtNo = dtNo + 1
+                If intPart >= 3 Then strAdd = strAdd & strTest
+                intPart = intPart + 1
             End If
         Next
 

@@ -48,7 +48,7 @@ Public Class GotoHazard
         Dim intSecurity As Integer                      'Store the security return value.
         Dim xmlDocOutput As New XmlDocument()           'XmlDocument for outputting the link Generation result.
         Dim strOutput As String                         'String for writing out the data as XML.
-        Dim strShareValid As String = "False"           'String to store if the hazard ID is valid or not.
+        Dim strRecordValid As String = "False"           'String to store if the hazard ID is valid or not.
         Dim strUserValid As String = "False"            'String to store if the user has access to this record.
         Dim strSysMessage As String                     'String to store the system message.
         Dim dtrHazard As SqlClient.SqlDataReader        'SQL Data Reader for extracting information.
@@ -66,7 +66,7 @@ Public Class GotoHazard
 
         If dtrHazard.Read Then
 
-            strShareValid = "True"
+            strRecordValid = "True"
 
             If Not IsDBNull(dtrHazard("HazardLocked")) Then
                 intHazardLocked = dtrHazard("HazardLocked")
@@ -80,14 +80,14 @@ Public Class GotoHazard
             End If
 
         Else
-            strShareValid = "False"
+            strRecordValid = "False"
         End If
 
         dtrHazard.Close()
 
         'Now check the security:
 
-        If strShareValid = "True" Then
+        If strRecordValid = "True" Then
 
             Dim securityChecker As New SecurityCheck
             securityChecker.UserID = intUserID
@@ -108,7 +108,7 @@ Public Class GotoHazard
         strOutput = "<checkhazard><hazarddata><hazardid>" _
                                         & intHazardID.ToString _
                                         & "</hazardid><hazardvalid>" _
-                                        & strShareValid.ToLower _
+                                        & strRecordValid.ToLower _
                                         & "</hazardvalid><uservalid>" _
                                         & strUserValid.ToLower _
                                         & "</uservalid><fmode>" _

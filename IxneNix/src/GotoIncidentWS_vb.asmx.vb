@@ -48,7 +48,7 @@ Public Class GotoIncident
         Dim intSecurity As Integer                      'Store the security return value.
         Dim xmlDocOutput As New XmlDocument()           'XmlDocument for outputting the link Generation result.
         Dim strOutput As String                         'String for writing out the data as XML.
-        Dim strShareValid As String = "False"           'String to store if the incident ID is valid or not.
+        Dim strRecordValid As String = "False"           'String to store if the incident ID is valid or not.
         Dim strUserValid As String = "False"            'String to store if the user has access to this record.
         Dim strSysMessage As String                     'String to store the system message.
         Dim dtrIncident As SqlClient.SqlDataReader      'SQL Data Reader for extracting information.
@@ -66,7 +66,7 @@ Public Class GotoIncident
 
         If dtrIncident.Read Then
 
-            strShareValid = "True"
+            strRecordValid = "True"
             If Not IsDBNull(dtrIncident("IncidentLocked")) Then
                 intIncidentLocked = dtrIncident("IncidentLocked")
             Else
@@ -79,14 +79,14 @@ Public Class GotoIncident
             End If
 
         Else
-            strShareValid = "False"
+            strRecordValid = "False"
         End If
 
         dtrIncident.Close()
 
         'Now check the security:
 
-        If strShareValid = "True" Then
+        If strRecordValid = "True" Then
 
             Dim securityChecker As New SecurityCheck
             securityChecker.UserID = intUserID
@@ -107,7 +107,7 @@ Public Class GotoIncident
         strOutput = "<checkincident><incidentdata><incidentid>" _
                             & intIncidentID.ToString _
                             & "</incidentid><incidentvalid>" _
-                            & strShareValid.ToLower _
+                            & strRecordValid.ToLower _
                             & "</incidentvalid><uservalid>" _
                             & strUserValid.ToLower _
                             & "</uservalid><fmode>" _

@@ -47,7 +47,7 @@ Public Class GotoMail
 
         Dim xmlDocOutput As New XmlDocument()           'XmlDocument for outputting the link Generation result.
         Dim strOutput As String                         'String for writing out the data as XML.
-        Dim strShareValid As String = "False"           'String to store if the mail ID is valid or not.
+        Dim strRecordValid As String = "False"           'String to store if the mail ID is valid or not.
         Dim strUserValid As String = "True"             'String to store if the user has access to this record.
         Dim strSysMessage As String                     'String to store the system message.
         Dim dtrHazard As SqlClient.SqlDataReader        'SQL Data Reader for extracting information.
@@ -59,9 +59,9 @@ Public Class GotoMail
         dtrHazard = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL)
 
         If dtrHazard.Read Then
-            strShareValid = "True"
+            strRecordValid = "True"
         Else
-            strShareValid = "False"
+            strRecordValid = "False"
         End If
 
         dtrHazard.Close()
@@ -71,7 +71,7 @@ Public Class GotoMail
         strOutput = "<checkmail><maildata><mailid>" _
                             & intMailID.ToString _
                             & "</mailid><mailvalid>" _
-                            & strShareValid.ToLower _
+                            & strRecordValid.ToLower _
                             & "</mailvalid><uservalid>" _
                             & strUserValid.ToLower _
                             & "</uservalid><fmode>" _

@@ -1683,12 +1683,12 @@ Public Class IncidentDetails
     ''' </summary>
     Public Function GetReceivedBy(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetReceivedBy = conOTHER
+        GetReceivedBy = conUNASSIGNED
 
         strSQLString = "SELECT ReceivedBy FROM tbl_ReceivedBy WHERE ReceivedByID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1706,12 +1706,12 @@ Public Class IncidentDetails
 
     Public Function GetLocation(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetLocation = conOTHER
+        GetLocation = conUNASSIGNED
 
         strSQLString = "SELECT Location FROM tbl_Location WHERE LocationID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1729,12 +1729,12 @@ Public Class IncidentDetails
 
     Public Function GetStatus(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetStatus = conOTHER
+        GetStatus = conUNASSIGNED
 
         strSQLString = "SELECT Status FROM tbl_Status WHERE StatusID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1752,12 +1752,12 @@ Public Class IncidentDetails
 
     Public Function GetConsequence(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetConsequence = conOTHER
+        GetConsequence = conUNASSIGNED
 
         strSQLString = "SELECT ConsequenceDescriptor FROM tbl_Consequence WHERE ConsequenceID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1775,12 +1775,12 @@ Public Class IncidentDetails
 
     Public Function GetLikelihood(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetLikelihood = conOTHER
+        GetLikelihood = conUNASSIGNED
 
         strSQLString = "SELECT LikelihoodDescriptor FROM tbl_Likelihood WHERE LikelihoodID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1799,12 +1799,12 @@ Public Class IncidentDetails
 
     Public Function GetOwner(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetOwner = conOTHER
+        GetOwner = conUNASSIGNED
 
         ' Under SQL Server's default NULL concatenation, a contact missing either name part yields
         ' NULL. That becomes "" here, not "Unassigned".
@@ -1824,12 +1824,12 @@ Public Class IncidentDetails
 
     Public Function GetInvestigation1(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetInvestigation1 = conOTHER
+        GetInvestigation1 = conUNASSIGNED
 
         strSQLString = "SELECT List1Value FROM tbl_IncidentInvestigationList1 WHERE List1ID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1847,12 +1847,12 @@ Public Class IncidentDetails
 
     Public Function GetInvestigation2(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetInvestigation2 = conOTHER
+        GetInvestigation2 = conUNASSIGNED
 
         strSQLString = "SELECT List2Value FROM tbl_IncidentInvestigationList2 WHERE List2ID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)
@@ -1870,12 +1870,12 @@ Public Class IncidentDetails
 
     Public Function GetInvestigation3(ByVal intKeyID As Integer)
 
-        Const conOTHER As String = "Unassigned"
+        Const conUNASSIGNED As String = "Unassigned"
 
         Dim reader As SqlDataReader
         Dim strSQLString As String
 
-        GetInvestigation3 = conOTHER
+        GetInvestigation3 = conUNASSIGNED
 
         strSQLString = "SELECT List3Value FROM tbl_IncidentInvestigationList3 WHERE List3ID = " & intKeyID.ToString
         reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQLString)

@@ -131,20 +131,20 @@ Public Class kbview
         Else
             divVote.Visible = False
             divVoteComplete.Visible = True
-            Dim intFeelsLike As Integer = 0
+            Dim intResponse As Integer = 0
             If rbRadio1.Checked = True Then
-                intFeelsLike = 1
+                intResponse = 1
             End If
             If rbRadio2.Checked = True Then
-                intFeelsLike = 2
+                intResponse = 2
             End If
             If rbRadio3.Checked = True Then
-                intFeelsLike = 3
+                intResponse = 3
             End If
 
             If IsNumeric(kbaid.Value) Then
                 intKBArticleID = kbaid.Value
-                oKnowledgeBase.SetFeedback(intKBArticleID, intFeelsLike)
+                oKnowledgeBase.SetFeedback(intKBArticleID, intResponse)
             End If
         End If
     End Sub

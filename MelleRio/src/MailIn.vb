@@ -564,7 +564,7 @@ Public Class MailIn
         Dim strAction As String
         Dim intSysReplicationType As Integer
         Dim strUpdateGUID As String
-        Dim objHazard_Incident As New HazardDetails
+        Dim objHazard As New HazardDetails
         Dim objIncident As New IncidentDetails
 
         intResult = 0
@@ -574,7 +574,7 @@ Public Class MailIn
 
         AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Starting to process Standard Mail")
 
-        objHazard_Incident.ConnectionString = strConnect
+        objHazard.ConnectionString = strConnect
         objIncident.ConnectionString = strConnect
         oRecordActionDetails1.Clear()
         oRecordActionDetails2.Clear()
@@ -729,8 +729,8 @@ Public Class MailIn
             Case 0
                 blnNew = True
             Case 1
-                objHazard_Incident.HazardID = intResult
-                If objHazard_Incident.GetHazardDetails Then
+                objHazard.HazardID = intResult
+                If objHazard.GetHazardDetails Then
                     blnNew = False
                 End If
                 AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Hazard Already Exists")
@@ -887,7 +887,7 @@ Public Class MailIn
 
         AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Finished processing standard mail")
 
-        objHazard_Incident = Nothing
+        objHazard = Nothing
         objIncident = Nothing
 
     End Sub
