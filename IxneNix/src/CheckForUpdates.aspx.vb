@@ -21,7 +21,7 @@ Public Class CheckForUpdates
     ''' A missing setting gives 0, but a non-numeric value makes CInt throw while the page object is
     ''' built, before the Try in Page_Load can catch it.
     ''' </summary>
-    Private intSupportServicesTimeout As String = CStr(CInt(System.Configuration.ConfigurationSettings.AppSettings("SupportServicesTimeout")))
+    Private intSupportServicesTimeout As Integer = CInt(System.Configuration.ConfigurationSettings.AppSettings("SupportServicesTimeout"))
 
 #Region " Web Form Designer Generated Code "
 
@@ -86,7 +86,7 @@ Public Class CheckForUpdates
             objServicesCredentials.Password = strSupportServicesPassword
             objServicesCredentials.Domain = strSupportServicesDomain
             objProductServices.Credentials = objServicesCredentials
-            objProductServices.Timeout = CInt(intSupportServicesTimeout)
+            objProductServices.Timeout = intSupportServicesTimeout
 
             ' The reply goes into the label as returned, so any markup in it is rendered as HTML.
             SupportServicesMessage = objProductServices.CheckForUpgrades(ApplicationName, CurrentVersion)

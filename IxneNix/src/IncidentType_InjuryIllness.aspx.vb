@@ -110,8 +110,8 @@ Public Class IncidentType_InjuryIllness
                     oIncidentTypeDetails.MechanismOfInjuryDiseaseID = CType(lstMechanismOfInjuryDisease.SelectedItem.Value, Integer)
 
                     'text boxes
-                    oIncidentTypeDetails.Notes = CType(txtNotes.Text, String)
-                    oIncidentTypeDetails.AdditionalNotes = CType(txtAdditionalNotes.Text, String)
+                    oIncidentTypeDetails.Notes = txtNotes.Text
+                    oIncidentTypeDetails.AdditionalNotes = txtAdditionalNotes.Text
 
                     oIncidentTypeDetails.Set_Details()
 

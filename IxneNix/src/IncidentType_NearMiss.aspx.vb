@@ -106,7 +106,7 @@ Public Class IncidentType_NearMiss
                     oIncidentTypeDetails.UpdatedByID = intCurrentUser
 
                     'text boxes
-                    oIncidentTypeDetails.Notes = CType(txtNotes.Text, String)
+                    oIncidentTypeDetails.Notes = txtNotes.Text
 
                     oIncidentTypeDetails.Set_Details()
 

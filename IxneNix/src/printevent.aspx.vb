@@ -78,11 +78,8 @@ Public Class printevent
 
                         If oSecurityCheck.RunCheck Then
 
-                            oUserQueues = New DataSet
-                            oEventQueues = New DataSet
-
-                            oUserQueues = Me.Get_UserQueues(CInt(oSecurityCheck.UserID))
-                            oEventQueues = Me.Get_EventQueues(CInt(intEventID))
+                            oUserQueues = Me.Get_UserQueues(oSecurityCheck.UserID)
+                            oEventQueues = Me.Get_EventQueues(intEventID)
                             For m = 0 To oEventQueues.Tables(0).Rows.Count - 1
                                 If Not IsDBNull(oEventQueues.Tables(0).Rows(m).Item("QueueID")) Then
                                     nQueueID = CInt(oEventQueues.Tables(0).Rows(m).Item("QueueID"))

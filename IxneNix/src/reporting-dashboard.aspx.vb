@@ -687,13 +687,13 @@ Public Class reporting_dashboard
 
                     strChartURL = strChartBaseURL & "?xValues=" & strChartXData & "&yValues=" & strChartYData & "&ChartType=" & strTransform.ToLower
                     If intWidth <> -1 Then
-                        strChartURL = strChartURL & "&ChartWidth=" & CType(intWidth.ToString, String)
+                        strChartURL = strChartURL & "&ChartWidth=" & intWidth.ToString
                     End If
                     If intHeight <> -1 Then
-                        strChartURL = strChartURL & "&ChartHeight=" & CType(intHeight.ToString, String)
+                        strChartURL = strChartURL & "&ChartHeight=" & intHeight.ToString
                     End If
                     If intPie <> -1 Then
-                        strChartURL = strChartURL & "&PiePerimeter=" & CType(intPie.ToString, String)
+                        strChartURL = strChartURL & "&PiePerimeter=" & intPie.ToString
                     End If
                     strChartURL = strChartURL & "&Print=False"
 

@@ -361,24 +361,12 @@ Public Class MailIn
         Dim blnDownloadSuccessful As Boolean
         Dim blnUndeliverable As Boolean
 
-        Dim strPOP3Server2 As String
-        Dim strPOP3Profile2 As String
-        Dim strPOP3Password2 As String
-        Dim strTempFolder2 As String
-        Dim strErrorEmail2 As String
-
         Dim Email As Quiksoft.EasyMail.Parse.EmailMessage
         Dim objFileStream As System.IO.FileStream
         Dim intMessageCount As Int32
         Dim strSubject As String
         Dim strSubject2 As String
         Dim strQSTempFilename As String
-
-        strPOP3Server2 = CType(strPOP3Server, String)
-        strPOP3Profile2 = CType(strPOP3Profile, String)
-        strPOP3Password2 = CType(strPOP3Password, String)
-        strTempFolder2 = CType(strTempFolder, String)
-        strErrorEmail2 = CType(strErrorEmail, String)
 
         ' here we're going to do our actual processing
         '
@@ -387,12 +375,12 @@ Public Class MailIn
         blnLookForMail = True
 
         While blnLookForMail = True
-            AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Logging on to POP3 Server " & strPOP3Profile2)
+            AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Logging on to POP3 Server " & strPOP3Profile)
             Try
                 ' Attempt to log on to the POP3 server
-                objPOP3.Connect(strPOP3Server2)
+                objPOP3.Connect(strPOP3Server)
                 AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> POP3 server connected successfully")
-                objPOP3.Login(strPOP3Profile2, strPOP3Password2, CType(2, Quiksoft.EasyMail.POP3.AuthMode))
+                objPOP3.Login(strPOP3Profile, strPOP3Password, CType(2, Quiksoft.EasyMail.POP3.AuthMode))
                 AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> POP3 server logged on successfully")
             Catch objException As Exception
                 blnError = True
@@ -412,7 +400,7 @@ Public Class MailIn
                     AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Current POP3 server contains no messages")
                     blnError = True
                     blnLookForMail = False
-                    SendErrorEmail(objException.Message & " - " & objException.Source, strErrorEmail2)
+                    SendErrorEmail(objException.Message & " - " & objException.Source, strErrorEmail)
                 End Try
             End If
 
@@ -441,7 +429,7 @@ Public Class MailIn
                         ' Save the message to a temporary file
                         ' Correct_Filename makes the filename valid before generating it. 
                         strQSTempFilename = Correct_Filename("message_" & strMessageID & ".eml")
-                        objFileStream = New System.IO.FileStream(strTempFolder2 & strQSTempFilename, IO.FileMode.Create, IO.FileAccess.ReadWrite)
+                        objFileStream = New System.IO.FileStream(strTempFolder & strQSTempFilename, IO.FileMode.Create, IO.FileAccess.ReadWrite)
                         objPOP3.DownloadMessage(1, objFileStream)
 
                         ' Move the file pointer back to the beginning and load the
@@ -476,12 +464,12 @@ Public Class MailIn
                                 ' the subject line still includes a record number
                                 ' so we're assuming that this is still a valid email to be used 
                                 ' for the current record
-                                Process_StandardMail(Email, strTempFolder2, strSubject, blnUndeliverable)
+                                Process_StandardMail(Email, strTempFolder, strSubject, blnUndeliverable)
                             Else
                                 AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> This is junk mail and does not need processing!")
                             End If
                         Else
-                            Process_StandardMail(Email, strTempFolder2, strSubject, blnUndeliverable)
+                            Process_StandardMail(Email, strTempFolder, strSubject, blnUndeliverable)
                         End If
                     End If
                     Catch objException As Exception
@@ -504,9 +492,9 @@ Public Class MailIn
 
                     ' Delete the temporary file from the disk now
                     Try
-                        While System.IO.File.Exists(strTempFolder2 & strQSTempFilename)
-                            AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> File " & strTempFolder2 & strQSTempFilename & " still exists")
-                            System.IO.File.Delete(strTempFolder2 & strQSTempFilename)
+                        While System.IO.File.Exists(strTempFolder & strQSTempFilename)
+                            AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> File " & strTempFolder & strQSTempFilename & " still exists")
+                            System.IO.File.Delete(strTempFolder & strQSTempFilename)
                         End While
                         AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Temporary file has been deleted")
                     Catch objException As Exception
@@ -523,7 +511,7 @@ Public Class MailIn
 
         ' finally, delete the temp directory if no files remain
         Try
-            System.IO.Directory.Delete(strTempFolder2)
+            System.IO.Directory.Delete(strTempFolder)
         Catch objException As Exception
         End Try
 
