@@ -98,9 +98,9 @@ Public Class LevelOfRisk
             dsData = New DataSet
             'Obtain the notification details based upon the record type:
             Select Case intRecordTypeID
-                Case 1                                      'Hazard record.
+                Case RecordTypeEnum.hazard
                     dsData = systemTools.GetHazardContactSignOffRequirements(intRiskID, 0)
-                Case 2                                      'Incident record.
+                Case RecordTypeEnum.incident
                     dsData = systemTools.GetIncidentContactSignOffRequirements(intConsequenceID, 0)
             End Select
             'Write the values to the arrays:

@@ -199,7 +199,7 @@ Public Class signoff
 
 
             Select Case intRecordTypeID
-                Case 1 ' Hazard
+                Case RecordTypeEnum.hazard
 
                     ' %%% DATABASE OPERATION %%%
                     oHazardDetails.HazardID = intRecordID
@@ -268,7 +268,7 @@ Public Class signoff
 
                     End If
 
-                Case 2 ' Incident
+                Case RecordTypeEnum.incident
 
                     ' %%% DATABASE OPERATION %%%
                     oIncidentDetails.IncidentID = intRecordID
@@ -339,16 +339,16 @@ Public Class signoff
             End Select
 
             Select Case intRecordTypeID
-                Case 1 ' Hazard
+                Case RecordTypeEnum.hazard
                     ltPageTitle.Text = "Hazard Sign Off [ Hazard No. " + intRecordID.ToString + " ]"
-                Case 2 ' Incident
+                Case RecordTypeEnum.incident
                     ltPageTitle.Text = "Incident Sign Off [ Incident No. " + intRecordID.ToString + " ]"
             End Select
 
             Select Case intRecordTypeID
-                Case 1 ' Hazard
+                Case RecordTypeEnum.hazard
                     oSystemTools.Lock_Unlock_Hazard(intRecordID, intLoggedBy)
-                Case 2 ' Incident
+                Case RecordTypeEnum.incident
                     oSystemTools.Lock_Unlock_Incident(intRecordID, intLoggedBy)
             End Select
 
@@ -465,7 +465,7 @@ Public Class signoff
                 If (intContactSlotID <> 0) And (intRecordID <> 0) And (intRecordTypeID <> 0) Then
 
                     Select Case intRecordTypeID
-                        Case 1 ' Hazard
+                        Case RecordTypeEnum.hazard
                             objRecordTypeDetails.RecordTypeID = 1
                             objRecordTypeDetails.GetRecordTypeDetails()
 
@@ -599,7 +599,7 @@ Public Class signoff
 
                             objContact = Nothing
 
-                        Case 2 ' Incident
+                        Case RecordTypeEnum.incident
                             objRecordTypeDetails.RecordTypeID = 2
                             objRecordTypeDetails.GetRecordTypeDetails()
 

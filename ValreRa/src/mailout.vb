@@ -500,7 +500,7 @@ Public Class MailOut
 
                             'Parse record Mail Text - Type Specific
                             Select Case intRecordTypeID
-                                Case 1 'Hazards
+                                Case RecordTypeEnum.hazard
                                     ' Text already parsed for action fields is parsed again for
                                     ' hazard or incident fields. Record types other than 1 and 2
                                     ' keep only the action-level substitution.
@@ -512,7 +512,7 @@ Public Class MailOut
                                     strMailSubjectSearch = objMailUtil.ParseHazardMailText(objHazardDetails, 0, strMailSubjectSearch, intRegionID)
                                     strMailMessageStandardSearch = objMailUtil.ParseHazardMailText(objHazardDetails, 0, strMailMessageStandardSearch, intRegionID)
                                     objHazardDetails = Nothing
-                                Case 2 'Incidents
+                                Case RecordTypeEnum.incident
                                     objIncidentDetails = New IncidentDetails
                                     objIncidentDetails.ConnectionString = strConnect
                                     objIncidentDetails.IncidentID = intParentID
@@ -1026,10 +1026,10 @@ Public Class MailOut
                 '--- Load object and properties ---'
 
                 Select Case intParentTypeID
-                    Case 1 'Hazards
+                    Case RecordTypeEnum.hazard
                         objHazardDetails.HazardID = intParentID
                         objHazardDetails.GetHazardDetails()
-                    Case 2 'Incidents
+                    Case RecordTypeEnum.incident
                         objIncidentDetails.IncidentID = intParentID
                         objIncidentDetails.GetIncidentDetails()
                 End Select
@@ -1232,7 +1232,7 @@ Public Class MailOut
 
                         End If
 
-                    Case 74, 75
+                    Case AuditLogChangeType.ActionNotification, 75
                         'Required Feilds
                         If Not IsDBNull(sqlDsAuditLog.Tables(0).Rows(i)("Subject")) Then
                             strMailSubject = CType(sqlDsAuditLog.Tables(0).Rows(i)("Subject"), String)
