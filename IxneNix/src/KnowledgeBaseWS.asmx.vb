@@ -71,7 +71,7 @@ Public Class knowledgebase1
 
         'Build up the XML string.
         Dim strOutput As String = "<Article>" _
-                                    & "<ArticleNum>" & EscapeText(CStr(KnowledgeBase.ArticleNum)) & "</ArticleNum>" _
+                                    & "<ArticleNum>" & System.Security.SecurityElement.Escape(CStr(KnowledgeBase.ArticleNum)) & "</ArticleNum>" _
                                     & "<ArticleID>" & KnowledgeBase.ArticleID.ToString
 
 
@@ -80,7 +80,7 @@ Public Class knowledgebase1
                                    & "</ArticleRecordTypeID>" _
                                    & "<ArticleRecordType>" & Replace(KnowledgeBase.RecordType, "<", "&lt;") _
                                    & "</ArticleRecordType>" _
-                                   & "<ArticleURL>" & EscapeText(KnowledgeBase.ArticleURL) _
+                                   & "<ArticleURL>" & System.Security.SecurityElement.Escape(KnowledgeBase.ArticleURL) _
                                    & "</ArticleURL>" _
                                    & "<ArticleTitle>" & Replace(KnowledgeBase.ArticleTitle, "<", "&lt;") _
                                    & "</ArticleTitle>" _
@@ -133,10 +133,6 @@ Public Class knowledgebase1
         xmlDocOutput.LoadXml(strOutput)
         Return xmlDocOutput
 
-    End Function
-
-    Private Function EscapeText(ByVal strValue As String) As String
-        Return Replace(Replace(strValue, "&", "&amp;"), "<", "&lt;")
     End Function
 
     Private Function CDataText(ByVal strValue As String) As String

@@ -46,8 +46,8 @@ Public Class Report1
 #End Region
 
     ''' <summary>
-    ''' Wraps the details of the given report id in SystemReport and ReportDetails. '&amp;', '&lt;' and '&gt;'
-    ''' are escaped in Name and Description.
+    ''' Wraps the details of the given report id in SystemReport and ReportDetails. Name and Description
+    ''' are XML-escaped.
     ''' </summary>
     <WebMethod()> Public Function GetReportByID(ByVal intReportID As Integer) As XmlDocument
 		Dim oReportDetails As New ReportDetails
@@ -57,9 +57,9 @@ Public Class Report1
 		
 		oReportDetails.ID = intReportID
 		oReportDetails.GetReportDetails()
-		' Replace specific characters in name: '&' => '&amp;', '<' => '&lt;', '>' => '&gt;'
-		oReportDetails.Name = Replace(Replace(Replace(oReportDetails.Name, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
-		oReportDetails.Description = Replace(Replace(Replace(oReportDetails.Description, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")		
+		' Escape XML's special characters in name and description: '&' => '&amp;', '<' => '&lt;' and so on
+		oReportDetails.Name = System.Security.SecurityElement.Escape(oReportDetails.Name)
+		oReportDetails.Description = System.Security.SecurityElement.Escape(oReportDetails.Description)		
 		
 		strXML = "<ReportDetails><ReportID>" & oReportDetails.ID.ToString() & _
 				"</ReportID><ReportName>" & oReportDetails.Name & _

@@ -47,8 +47,8 @@ Public Class updatetemplate
 
 	''' <summary>
 	''' Loads the template through the DSN connection string and wraps it in UpdateTemplate and
-	''' TemplateData. TemplateName, Subject, MailTo, MailCc and MailBcc get '&amp;', '&lt;' and '&gt;'
-	''' escaped.
+	''' TemplateData. TemplateName, Subject, MailTo, MailCc and MailBcc are
+	''' XML-escaped.
 	''' </summary>
 	<WebMethod()> Public Function UpdateTemplate(ByVal intTemplateID As Integer) As XmlDocument
 		Dim strConnect As String = System.Configuration.ConfigurationSettings.AppSettings("DSN")
@@ -61,15 +61,15 @@ Public Class updatetemplate
 		oRUTemplateDetails.ConnectionString = strConnect
 		oRUTemplateDetails.TemplateID = intTemplateID
 		oRUTemplateDetails.GetUpdateTemplateDetails()
-		' Replace specific characters in name: '&' => '&amp;', '<' => '&lt;', '>' => '&gt;'
-		oRUTemplateDetails.TemplateName = EscapeXml(oRUTemplateDetails.TemplateName)
-		oRUTemplateDetails.Subject = EscapeXml(oRUTemplateDetails.Subject)		
+		' Escape XML's special characters in name and subject: '&' => '&amp;', '<' => '&lt;' and so on
+		oRUTemplateDetails.TemplateName = System.Security.SecurityElement.Escape(oRUTemplateDetails.TemplateName)
+		oRUTemplateDetails.Subject = System.Security.SecurityElement.Escape(oRUTemplateDetails.Subject)		
 		
 		strXML = "<TemplateData><TemplateName>" & oRUTemplateDetails.TemplateName & _
 				"</TemplateName><UpdateTypeID>" & oRUTemplateDetails.UpdateTypeID.ToString() & _
-				"</UpdateTypeID><MailTo>" & EscapeXml(oRUTemplateDetails.MailTo) & _
-				"</MailTo><MailCc>" & EscapeXml(oRUTemplateDetails.MailCc) & _
-				"</MailCc><MailBcc>" & EscapeXml(oRUTemplateDetails.MailBcc) & _
+				"</UpdateTypeID><MailTo>" & System.Security.SecurityElement.Escape(oRUTemplateDetails.MailTo) & _
+				"</MailTo><MailCc>" & System.Security.SecurityElement.Escape(oRUTemplateDetails.MailCc) & _
+				"</MailCc><MailBcc>" & System.Security.SecurityElement.Escape(oRUTemplateDetails.MailBcc) & _
 				"</MailBcc><Subject>" & oRUTemplateDetails.Subject & _
 				"</Subject><Body><![CDATA[" & Replace(oRUTemplateDetails.Body, "]]>", "]]]]><![CDATA[>") & _
 				"]]></Body><SignatureID>" & oRUTemplateDetails.SignatureID.ToString() & "</SignatureID></TemplateData>"
@@ -78,10 +78,6 @@ Public Class updatetemplate
 		xmlDoc.LoadXml(strXML)
 		Return xmlDoc
 
-	End Function
-
-	Private Function EscapeXml(ByVal strValue As String) As String
-		Return Replace(Replace(Replace(strValue, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 	End Function
 
 End Class
