@@ -713,8 +713,8 @@ Public Class KnowledgeBase
 
             objReader = SQLHelper.ExecuteReader(strConnString, CommandType.Text, strSQL)
 
-            ' If the counter row is missing, intArticleID keeps the caller's value, the UPDATE
-            ' below changes nothing, and that value is used for the insert. Example:
+            ' If the counter row is missing, intArticleID keeps the caller's value, and that
+            ' value is used for the insert. Example:
             ' ArticleCount 41 with prefix "KB" gives ArticleID 42 and ArticleNum "KB42".
             If objReader.Read() Then
                 intArticleID = CInt(objReader("ArticleCount"))
@@ -726,13 +726,6 @@ Public Class KnowledgeBase
             'Update the Article number record for the new value
             strArticleNum = strArticlePrefix & intArticleID.ToString()
             objReader.Close()
-
-            ' The counter is written before the INSERT runs, so a failed INSERT still leaves
-            ' the counter advanced. Its row count is not checked, and intResult is overwritten
-            ' by the save.
-            strSQL = "UPDATE tbl_kbcounters SET ArticleCount = " & intArticleID.ToString() & " Where RecID=1 AND ArticleCount < " & intArticleID.ToString()
-
-            intResult = SQLHelper.ExecuteNonQuery(strConnString, CommandType.Text, strSQL)
 
             'Build the SQL Statement to save the data from scratch
             strFields = _

@@ -945,9 +945,6 @@ Public Class OHSContacts
             intID = NewID
             dtrDataReader.Close()
 
-            strSQL = "UPDATE tbl_Counters SET UnmanagedContacts = " & NewID.ToString & " Where RecID=1 AND UnmanagedContacts > " & NewID.ToString
-            intResult = SqlHelper.ExecuteNonQuery(vsvDatabase, CommandType.Text, strSQL)
-
             strFields = "(RecNum, SiteID, CID, " & _
             "DateEntered, " & _
             "LastUpdated, " & _
