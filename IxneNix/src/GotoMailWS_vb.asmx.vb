@@ -41,14 +41,14 @@ Public Class GotoMail
 
 #End Region
 
-    <WebMethod()> Public Function CheckMail(ByVal intMailID As Integer, ByVal intUserID As Integer, ByVal intFMode As Integer) As XmlDocument
+    <WebMethod(EnableSession:=True)> Public Function CheckMail(ByVal intMailID As Integer, ByVal intUserID As Integer, ByVal intFMode As Integer) As XmlDocument
 
         'Variable Declarations:
 
         Dim xmlDocOutput As New XmlDocument()           'XmlDocument for outputting the link Generation result.
         Dim strOutput As String                         'String for writing out the data as XML.
         Dim strRecordValid As String = "False"           'String to store if the mail ID is valid or not.
-        Dim strUserValid As String = "True"             'String to store if the user has access to this record.
+        Dim strUserValid As String = "False"            'String to store if the user has access to this record.
         Dim strSysMessage As String                     'String to store the system message.
         Dim dtrHazard As SqlClient.SqlDataReader        'SQL Data Reader for extracting information.
         Dim strSQL As String                            'String for storing any SQL Queries.
@@ -66,6 +66,10 @@ Public Class GotoMail
 
         dtrHazard.Close()
         dtrHazard = Nothing
+
+        'Now check the user: a mail is open to the user signed on in this session, as in email_details.
+        Dim oSecurityCheck As New SecurityCheck
+        If oSecurityCheck.RunCheck() AndAlso oSecurityCheck.UserID = intUserID Then strUserValid = "True"
 
         'Output the XmlDocument.
         strOutput = "<checkmail><maildata><mailid>" _

@@ -48,7 +48,7 @@ Public Class IncidentType_InjuryIllness
         If oSecurityCheck.RunCheck Then
             If oSecurityCheck.IsAdministrator Then
                 bolIsAdmin = True
-            ElseIf IsNumeric(Request.QueryString("incidentid")) Then
+            ElseIf IsNumeric(Request.QueryString("incidentid")) AndAlso oSecurityCheck.CheckIncident(CInt(Request.QueryString("incidentid")), oSecurityCheck.UserID) > 0 Then
                 intIncidentID = CType(Request.QueryString("incidentid"),Integer)
                 bolHasRights = True
             End If
@@ -94,7 +94,7 @@ Public Class IncidentType_InjuryIllness
                     intIncidentID = CType(CType(hdnIncidentID, HtmlInputControl).Value, Integer)
                 End If
 
-                If intIncidentID <> 0 And intIncidentTypeID <> 0 Then
+                If intIncidentID <> 0 And intIncidentTypeID <> 0 AndAlso (bolIsAdmin OrElse oSecurityCheck.CheckIncident(intIncidentID, oSecurityCheck.UserID) > 0) Then
                     oIncidentTypeDetails.IncidentID = intIncidentID
                     oIncidentTypeDetails.IncidentTypeID = intIncidentTypeID
                     oIncidentTypeDetails.SiteID = intSiteID

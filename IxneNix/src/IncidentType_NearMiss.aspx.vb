@@ -47,7 +47,7 @@ Public Class IncidentType_NearMiss
         If oSecurityCheck.RunCheck Then
             If oSecurityCheck.IsAdministrator Then
                 bolIsAdmin = True
-            ElseIf IsNumeric(Request.QueryString("incidentid")) Then
+            ElseIf IsNumeric(Request.QueryString("incidentid")) AndAlso oSecurityCheck.CheckIncident(CInt(Request.QueryString("incidentid")), oSecurityCheck.UserID) > 0 Then
                 intIncidentID = CType(Request.QueryString("incidentid"),Integer)
                 bolHasRights = True
             End If
@@ -97,7 +97,7 @@ Public Class IncidentType_NearMiss
                     intIncidentID = CType(CType(hdnIncidentID, HtmlInputControl).Value, Integer)
                 End If
 
-                If intIncidentID <> 0 And intIncidentTypeID <> 0 Then
+                If intIncidentID <> 0 And intIncidentTypeID <> 0 AndAlso (bolIsAdmin OrElse oSecurityCheck.CheckIncident(intIncidentID, oSecurityCheck.UserID) > 0) Then
                     oIncidentTypeDetails.IncidentID = intIncidentID
                     oIncidentTypeDetails.IncidentTypeID = intIncidentTypeID
                     oIncidentTypeDetails.SiteID = intSiteID

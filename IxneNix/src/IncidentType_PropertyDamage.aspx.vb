@@ -48,7 +48,7 @@ Public Class IncidentType_PropertyDamage
         If oSecurityCheck.RunCheck() = True Then
             If oSecurityCheck.IsAdministrator() = True Then
                 IsAdmin = True
-            ElseIf IsNumeric(Request.QueryString("incidentid")) Then
+            ElseIf IsNumeric(Request.QueryString("incidentid")) AndAlso oSecurityCheck.CheckIncident(CInt(Request.QueryString("incidentid")), oSecurityCheck.UserID) > 0 Then
                 lngIncidentID = CInt(Request.QueryString("incidentid"))
                 IsOwner = True
             End If
@@ -90,7 +90,7 @@ Public Class IncidentType_PropertyDamage
                 If IsNumeric(hdnIncidentID.Value) Then
                     lngIncidentID = CInt(hdnIncidentID.Value)
                 End If
-                If (lngIncidentID <> 0 And lngIncidentTypeID <> 0) Then
+                If (lngIncidentID <> 0 And lngIncidentTypeID <> 0) AndAlso (IsAdmin OrElse oSecurityCheck.CheckIncident(lngIncidentID, oSecurityCheck.UserID) > 0) Then
 
                     oIncidentTypeDetails.IncidentID = lngIncidentID
                     oIncidentTypeDetails.IncidentTypeID = lngIncidentTypeID

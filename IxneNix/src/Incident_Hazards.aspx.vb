@@ -13,6 +13,7 @@ Public Class Incident_Hazards
     Dim intMode As Integer = 0
     Dim intIncidentID As Integer
     Dim intHazardID As Integer
+    Dim oSecurityCheck As New SecurityCheck
 
 #Region " Web Form Designer Generated Code "
 
@@ -32,6 +33,8 @@ Public Class Incident_Hazards
 
         intIncidentID = 0
         intHazardID = 0
+
+        If Not oSecurityCheck.RunCheck() Then Response.Redirect("denied.aspx")
 
         If Request.TotalBytes = 0 Then
 
@@ -55,6 +58,7 @@ Public Class Incident_Hazards
             Else
                 intIncidentID = 0
             End If
+            If oSecurityCheck.CheckIncident(intIncidentID, oSecurityCheck.UserID) = 0 Then Response.Redirect("denied.aspx")
 
             If IsNumeric(Request.Form("hdnHazardID")) Then
                 intHazardID = Request.Form("hdnHazardID")

@@ -59,6 +59,13 @@ Public Class Actions
 			hdnParentID.Value = intParentID.ToString()
 			hdnParentTypeID.Value = intParentTypeID.ToString()
 			If intParentID <> 0 And intParentTypeID <> 0 Then
+				If Not oSecurityCheck.RunCheck() Then Response.Redirect("denied.aspx")
+				Select Case intParentTypeID
+					Case RecordTypeEnum.hazard
+						If oSecurityCheck.CheckHazard(intParentID, oSecurityCheck.UserID) = 0 Then Response.Redirect("denied.aspx")
+					Case RecordTypeEnum.incident
+						If oSecurityCheck.CheckIncident(intParentID, oSecurityCheck.UserID) = 0 Then Response.Redirect("denied.aspx")
+				End Select
 				Set_RecordActions(intParentID, intParentTypeID)
 			End If
 

@@ -48,7 +48,7 @@ Public Class IncidentType_EquipmentDamage
         If oSecurityCheck.RunCheck Then
             If oSecurityCheck.IsAdministrator Then
                 blnIsAdmin = True
-            ElseIf IsNumeric(Request.QueryString.Item("incidentid")) Then
+            ElseIf IsNumeric(Request.QueryString.Item("incidentid")) AndAlso oSecurityCheck.CheckIncident(CInt(Request.QueryString.Item("incidentid")), oSecurityCheck.UserID) > 0 Then
                 intIncidentID = CInt(Request.QueryString.Item("incidentid"))
                 blnIsInvestigator = True
             End If
@@ -94,7 +94,7 @@ Public Class IncidentType_EquipmentDamage
                 If IsNumeric(hdnIncidentTypeID.Value) Then intIncidentTypeID = CInt(hdnIncidentTypeID.Value)
                 If IsNumeric(hdnIncidentID.Value) Then intIncidentID = CInt(hdnIncidentID.Value)
 
-                If Not intIncidentID = 0 And Not intIncidentTypeID = 0 Then
+                If Not intIncidentID = 0 And Not intIncidentTypeID = 0 AndAlso (blnIsAdmin OrElse oSecurityCheck.CheckIncident(intIncidentID, oSecurityCheck.UserID) > 0) Then
                     oIncidentTypeDetails.IncidentID = intIncidentID
                     oIncidentTypeDetails.IncidentTypeID = intIncidentTypeID
 

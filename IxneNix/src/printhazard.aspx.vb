@@ -67,6 +67,9 @@ Public Class printhazard
 		End If
 
 		If intHazardID <> 0 Then
+			If Not oSecurityCheck.RunCheck() OrElse oSecurityCheck.CheckHazard(intHazardID, oSecurityCheck.UserID) = 0 Then
+				Response.Redirect("denied.aspx")
+			End If
 			'retrieves the details for the particular hazard selected.
 			oHazardDetails.ConnectionString = strConnect
 			oHazardDetails.HazardID = intHazardID

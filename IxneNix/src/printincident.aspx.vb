@@ -67,6 +67,9 @@ Public Class printincident
 		End If
 
 		If intIncidentID <> 0 Then
+			If Not oSecurityCheck.RunCheck() OrElse oSecurityCheck.CheckIncident(intIncidentID, oSecurityCheck.UserID) = 0 Then
+				Response.Redirect("denied.aspx")
+			End If
 			'retrieves the details for the particular incident selected.
 			oIncidentDetails.ConnectionString = strConnect
 			oIncidentDetails.IncidentID = intIncidentID

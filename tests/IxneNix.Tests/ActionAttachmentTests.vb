@@ -49,6 +49,11 @@ Public Class ActionAttachmentTests
             {"txtDueDate", "12/30/2030"}, {"txtTrigger1", "12/31/2030 10:30"}, {"txtRecipients1", "boss@example.com"}, _
             {"txtTrigger5", "01/15/2031"}, {"txtFirstName", "Ann"}, {"txtLastName", "Lee"}})
 
+        ' the hazard's actions are listed to those who may open the hazard
+        oSite.GetPage("actions.aspx?parentid=" & intHazardID & "&parenttypeid=1")
+        Assert.EndsWith("/denied.aspx", oSite.LastURL)
+        SqlHelper.ExecuteNonQuery(strDSN, CommandType.Text, "INSERT INTO tbl_HazardACL (HazardID, SiteID, RecNum) SELECT @ID, 1, RecNum FROM tbl_Contacts WHERE Username = @Username", _
+            New SqlParameter("@ID", intHazardID), New SqlParameter("@Username", strUsername))
         Dim strList As String = Net.WebUtility.HtmlDecode(oSite.GetPage("actions.aspx?parentid=" & intHazardID & "&parenttypeid=1"))
         Assert.Contains("cmdRecordClick(this, '" & intActionID & "');", strList)
         Assert.Contains("Fence the pit", strList)

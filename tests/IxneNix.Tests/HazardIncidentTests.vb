@@ -65,6 +65,9 @@ Public Class HazardIncidentTests
         Assert.Equal(1, AuditCount(intID, 2, 200))
         Assert.Equal("supervisor@localhost", Scalar("SELECT MailTo FROM tbl_RecordAudit WHERE ParentTypeID = 2 AND ActionID = 240 AND ParentID = " & intID))
         Assert.Contains(strDescription, oSite.GetPage("incidents.aspx?orderbyid=1"))
+        ' the print view shows it to those who may open it, and to no visitor
+        Assert.Contains(strDescription, oSite.GetPage("printincident.aspx?incidentid=" & intID))
+        Assert.DoesNotContain(strDescription, New Site().GetPage("printincident.aspx?incidentid=" & intID))
     End Sub
 
     <Fact>
@@ -72,6 +75,7 @@ Public Class HazardIncidentTests
         Dim oSite As Site = Site.SignedOn()
         Dim intID As Integer = CreateRecord(oSite, "manage_hazard.aspx?hazardid=0", New Hashtable From {{"txtDescription", Unique("Trip hazard")}, {"hdnDetails", "<p>Cable across the <b>doorway</b></p>"}})
         Assert.Contains("<p>Cable across the <b>doorway</b></p>", oSite.GetPage("printhazard.aspx?hazardid=" & intID))
+        Assert.DoesNotContain("doorway", New Site().GetPage("printhazard.aspx?hazardid=" & intID))
     End Sub
 
     <Fact>
@@ -185,6 +189,16 @@ Public Class HazardIncidentTests
         Assert.Equal("1", Value(oDoc, "hazardlocked"))
         Assert.Equal("System Administrator", Value(oDoc, "lockedby"))
         Assert.Equal("3", Value(oDoc, "fmode"))
+    End Sub
+
+    <Fact>
+    Public Sub GotoMailOpensAMailToItsSignedOnUserOnly()
+        Dim intMailID As Integer = 1000000000 + New Random().Next(100000000) ' far above the IDs the mail services hand out
+        SqlHelper.ExecuteNonQuery(DSN, CommandType.Text, "INSERT INTO tbl_Mailbox (MailID, SiteID, Subject) VALUES (" & intMailID & ", 1, 'Goto')")
+        Dim strURL As String = "GotoMailWS_vb.asmx/CheckMail?intMailID=" & intMailID & "&intUserID=1&intFMode=0"
+        Dim oDoc As XmlDocument = Service(Site.SignedOn(), strURL)
+        Assert.Equal({"true", "true"}, {Value(oDoc, "mailvalid"), Value(oDoc, "uservalid")})
+        Assert.Equal("false", Value(Service(New Site(), strURL), "uservalid"))
     End Sub
 
 End Class

@@ -46,10 +46,10 @@ Public Class SignOffSearchTests
         Return oHazard.HazardID
     End Function
 
-    Private Shared Function NewIncident(ByVal strDescription As String) As Integer
+    Private Shared Function NewIncident(ByVal strDescription As String, Optional ByVal intLoggedByID As Integer = 0) As Integer
         Dim oIncident As New IncidentDetails With {.ConnectionString = strDSN}
         oIncident.IncidentID = New SystemTools With {.ConnectionString = strDSN}.Get_NewIncident()
-        oIncident.SiteID = 1 : oIncident.LoggedByID = AdminID() : oIncident.UpdatedByID = AdminID()
+        oIncident.SiteID = 1 : oIncident.LoggedByID = IIf(intLoggedByID = 0, AdminID(), intLoggedByID) : oIncident.UpdatedByID = AdminID()
         oIncident.Description = strDescription : oIncident.StatusID = 1 : oIncident.ConsequenceID = 4
         oIncident.IncidentContacts = Contacts(GetType(IncidentDetails.IncidentContactDetails))
         oIncident.SetIncidentDetails()
@@ -161,6 +161,19 @@ Public Class SignOffSearchTests
         Dim tblTypes As DataTable = SqlHelper.ExecuteDataset(strDSN, CommandType.Text, "SELECT IncidentTypeID, Notes FROM tbl_IncidentType_NearMiss WHERE IncidentID = @ID", New SqlParameter("@ID", intIncidentID)).Tables(0)
         Assert.Equal("Nearly hit twice", Assert.Single(tblTypes.Rows)("Notes"))
         Assert.Equal(strTypeID, tblTypes.Rows(0)("IncidentTypeID").ToString())
+
+        ' A user who is no administrator opens the types of his own incident only, and saves into no other
+        Dim strUsername As String = "u" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim oContact As New OHSContacts With {.SiteID = 1, .Username = strUsername, .Password = "pw", .FirstName = "Una", .Surname = strUsername, _
+            .IsUser = True, .LogonStatus = True, .Status = True}
+        oContact.Set_ContactDetails()
+        Dim oUser As Site = Site.SignedOn(strUsername, "pw")
+        oUser.GetPage("modules/incidenttypes/IncidentType_NearMiss.aspx?incidentid=" & intIncidentID)
+        Assert.EndsWith("/denied.aspx", oUser.LastURL)
+        Dim intUserID As Integer = CInt(SqlHelper.ExecuteDataset(strDSN, CommandType.Text, "SELECT RecNum FROM tbl_Contacts WHERE Username = @Username", New SqlParameter("@Username", strUsername)).Tables(0).Rows(0)(0))
+        oUser.GetPage("modules/incidenttypes/IncidentType_NearMiss.aspx?incidentid=" & NewIncident("His incident", intUserID))
+        oUser.PostBack(New Hashtable From {{"hdnIncidentID", intIncidentID.ToString}, {"txtNotes", "Not his"}})
+        Assert.Equal(1, CInt(Value("SELECT COUNT(*) FROM tbl_IncidentType_NearMiss WHERE IncidentID = @ID", intIncidentID)))
     End Sub
 
     <Fact>
@@ -177,6 +190,9 @@ Public Class SignOffSearchTests
         Assert.Contains(strRemove, Decoded(oSite.GetPage("Incident_Hazards.aspx?incidentid=" & intIncidentID)))
         oSite.Post("Incident_Hazards.aspx", New Hashtable From {{"hdnMode", "0"}, {"hdnIncidentID", intIncidentID}, {"hdnHazardID", intHazardID}})
         Assert.DoesNotContain(strRemove, Decoded(oSite.LastPage))
+        Assert.Equal(0, CInt(Value("SELECT COUNT(*) FROM tbl_IncidentHazards WHERE IncidentID = @ID", intIncidentID)))
+        ' a visitor who has not signed on links nothing
+        Call New Site().Post("Incident_Hazards.aspx", New Hashtable From {{"hdnMode", "1"}, {"hdnIncidentID", intIncidentID}, {"hdnHazardID", intHazardID}})
         Assert.Equal(0, CInt(Value("SELECT COUNT(*) FROM tbl_IncidentHazards WHERE IncidentID = @ID", intIncidentID)))
     End Sub
 
