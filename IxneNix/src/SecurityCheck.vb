@@ -150,6 +150,13 @@ Public Class SecurityCheck
 
         Dim blnIsMember As Boolean = False
 
+        strDSN = ConfigurationSettings.AppSettings("DSN")
+
+        ' A queue's members are its rows in tbl_QueueUsers; UserID must be set first.
+        strSQL = "SELECT QueueID FROM tbl_QueueUsers WHERE UserID = " & _intUserID.ToString() & " AND QueueID = " & intQueueID.ToString()
+        rdrData = SqlHelper.ExecuteReader(strDSN, CommandType.Text, strSQL)
+        blnIsMember = rdrData.Read()
+        rdrData.Close()
 
         Return blnIsMember
 

@@ -43,7 +43,7 @@ Public Class articlesmain
         If oSecurityCheck.RunCheck then
             If oSecurityCheck.IsAdministrator Then
                 blnAdmin = True
-            ElseIf IsNumeric(Request.QueryString("queueid")) Then
+            ElseIf IsNumeric(Request.QueryString("queueid")) AndAlso oSecurityCheck.IsQueueMember(CInt(Request.QueryString("queueid"))) Then
                 intQueueID = Request.QueryString("queueid")
                 blnUser = True
             End If

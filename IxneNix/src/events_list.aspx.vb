@@ -41,7 +41,7 @@ Public Class events_list
         If oSecurityCheck.RunCheck() = True Then
             If oSecurityCheck.IsAdministrator = True Then
                 blnAdministrator = True
-            ElseIf IsNumeric(Request.QueryString("recordtypeid")) Then
+            ElseIf IsNumeric(Request.QueryString("recordtypeid")) AndAlso oSecurityCheck.IsQueueMember(CInt(Request.QueryString("recordtypeid"))) Then
                 intRecordTypeID = CInt(Request.QueryString("recordtypeid"))
                 blnAccessRights = True
             End If

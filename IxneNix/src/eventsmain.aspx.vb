@@ -39,7 +39,7 @@ Public Class eventsmain
         If oSecurityCheck.RunCheck() = True Then
             If oSecurityCheck.IsAdministrator = True Then
                 blnAdministrator = True
-            ElseIf IsNumeric(Request.QueryString("queueid")) Then
+            ElseIf IsNumeric(Request.QueryString("queueid")) AndAlso oSecurityCheck.IsQueueMember(CInt(Request.QueryString("queueid"))) Then
                 Dim intQueueID As Integer = CInt(Request.QueryString("queueid"))
                 blnAccessRights = True
             End If

@@ -40,7 +40,7 @@ Public Class hotnewsmain
             If oSecurityCheck.IsAdministrator Then
                 bIsAdmin = True
             Else
-                If IsNumeric(Request.QueryString("recordtypeid")) Then
+                If IsNumeric(Request.QueryString("recordtypeid")) AndAlso oSecurityCheck.IsQueueMember(CInt(Request.QueryString("recordtypeid"))) Then
                     intRecordTypeID = CInt(Request.QueryString("recordtypeid"))
                     bIsQueueAdvisor = True
                 End If

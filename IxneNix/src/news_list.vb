@@ -45,7 +45,7 @@ Public Class news_list
         If oSecurityCheck.RunCheck then
             If oSecurityCheck.IsAdministrator Then
                 blnAdmin = True
-            ElseIf IsNumeric(Request.QueryString("recordtypeid")) Then
+            ElseIf IsNumeric(Request.QueryString("recordtypeid")) AndAlso oSecurityCheck.IsQueueMember(CInt(Request.QueryString("recordtypeid"))) Then
                 intRecordTypeID = Request.QueryString("recordtypeid")
                 blnUser = True
             End If

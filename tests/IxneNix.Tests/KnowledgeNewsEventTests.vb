@@ -81,6 +81,16 @@ Public Class KnowledgeNewsEventTests
             .IsUser = True, .LogonStatus = True, .Status = True}
         oUser.Set_ContactDetails()
         Dim oSite As Site = Site.SignedOn(strUsername, "pw")
+        ' the frames of a record type are open to its queue's members only
+        oSite.GetPage("modules/helpdesk_kb/articlesmain.aspx?queueid=1")
+        Assert.EndsWith("/denied.aspx", oSite.LastURL)
+        SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationManager.AppSettings("DSN"), CommandType.Text, "INSERT INTO tbl_QueueUsers (UserID, QueueID) SELECT RecNum, 1 FROM tbl_Contacts WHERE Username = '" & strUsername & "'")
+        For Each strPage As String In {"hotnews/hotnewsmain.aspx?recordtypeid=", "hotnews/news_list.aspx?recordtypeid=", "events/eventsmain.aspx?queueid="}
+            oSite.GetPage("modules/" & strPage & "1")
+            Assert.DoesNotContain("denied.aspx", oSite.LastURL)
+            oSite.GetPage("modules/" & strPage & "2")
+            Assert.EndsWith("/denied.aspx", oSite.LastURL)
+        Next
         ' the articles frame of record type 1 opens its list, which holds that type's articles only
         Dim strList As String = Regex.Match(oSite.GetPage("modules/helpdesk_kb/articlesmain.aspx?queueid=1"), "<iframe[^>]*src=""([^""]*)""").Groups(1).Value
         Assert.Contains(strTitle, oSite.GetPage("modules/helpdesk_kb/" & Net.WebUtility.HtmlDecode(strList)))
