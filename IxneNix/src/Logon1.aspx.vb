@@ -68,9 +68,9 @@ Public Class Logon1
             Dim strPassword As String
             strPassword = ""
 
-            ' Get any query string values
+            ' Get the username from the query string; a password is taken only when posted
             strUsername = Request.QueryString("username")
-            strPassword = Request.QueryString("password")
+            strPassword = Request.Form("password")
             ' Set the hidden text box to the password
             txtUsername.Text = strUsername
             hdnPassword.Value = strPassword
@@ -102,6 +102,11 @@ Public Class Logon1
     Public Sub btnSet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSet.ServerClick
 
         If lstSites.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
+        ' The site is set in Web.config, for every user: only a signed-on administrator sets it.
+        Dim oSecurityCheck As New SecurityCheck
+        If Not (oSecurityCheck.RunCheck() AndAlso oSecurityCheck.IsAdministrator()) Then
             Exit Sub
         End If
         Dim intMultiSiteID As Integer = CInt(lstSites.SelectedValue)

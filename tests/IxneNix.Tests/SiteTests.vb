@@ -9,6 +9,10 @@ Public Class SiteTests
         Assert.EndsWith("/default.aspx", oSite.LastURL)
         oSite.GetPage("navbar.aspx")
         Assert.EndsWith("/navbar.aspx", oSite.LastURL)
+        ' a password in the address is not written into the page
+        Dim oLink As New Site
+        oLink.GetPage("logon1.aspx?username=admin&password=admin")
+        Assert.Equal("", oLink.FormFields()("hdnPassword"))
     End Sub
 
     <Fact>
@@ -33,7 +37,12 @@ Public Class SiteTests
         Dim strConfig As String = Path.Combine(Site.RepositoryRoot, "IxneNix/Web.config")
         Dim strHeld As String = File.ReadAllText(strConfig)
         Try
-            Dim oSite As New Site
+            ' a visitor who has not signed on sets nothing
+            Dim oVisitor As New Site
+            oVisitor.GetPage("logon1.aspx")
+            oVisitor.PostBack(New Hashtable From {{"lstSites", "2"}, {"btnSet", "Set site"}})
+            Assert.Equal(strHeld, File.ReadAllText(strConfig))
+            Dim oSite As Site = Site.SignedOn()
             oSite.GetPage("logon1.aspx")
             ' the site restarts on its new settings: the redirect to logon1.aspx is not followed
             oSite.FollowRedirects = False
