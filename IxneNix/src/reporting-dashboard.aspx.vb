@@ -163,6 +163,8 @@ Public Class reporting_dashboard
             'Get Report Template
             Dim strCustomXML As String
             strCustomXML = Request.Form("txtReport")
+            ' The template is read-only to a user who is not an administrator: he runs a stored report only
+            If Not oSecurityCheck.IsAdministrator AndAlso SqlHelper.ExecuteDataset(strConnect, CommandType.Text, "SELECT ReportID FROM tbl_Reports WHERE REPLACE(Report, CHAR(13), '') = @Report", New SqlClient.SqlParameter("@Report", Replace("" & strCustomXML, vbCr, ""))).Tables(0).Rows.Count = 0 Then strCustomXML = ""
             strParam(1) = Request.Form("lstParam1")
             strParam(2) = Request.Form("lstParam2")
             strParam(3) = Request.Form("lstParam3")
@@ -449,6 +451,10 @@ Public Class reporting_dashboard
         intAvailableParametersCount = 1
         blnAvailableParametersQuery = False
         If strParameterQueries <> "" Then
+            If QueryCheck(strParameterQueries) = True Then
+                blnGetData = False
+                Return blnGetData
+            End If
             'If parameters query has been executed, return null results if not
             objAvailableParametersQueryResults = GetQueryParameters(strParameterQueries)
 
@@ -800,7 +806,7 @@ Public Class reporting_dashboard
                 strCellContents = ""
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intRowLoopCounter - 1)(intColumnLoopCounter - 1)) Then
                     strCellContents = CType(objResultsDataSet.Tables(0).Rows(intRowLoopCounter - 1)(intColumnLoopCounter - 1), String)
-                    objCustomHTMLTableRowCell.InnerHtml = strCellContents
+                    objCustomHTMLTableRowCell.InnerHtml = HttpUtility.HtmlEncode(strCellContents)
                 End If
 
                 objCustomHTMLTableRow.Cells.Add(objCustomHTMLTableRowCell)
@@ -1116,16 +1122,20 @@ Public Class reporting_dashboard
 
     Public Function QueryCheck(ByVal strQuery As String) As Boolean
         Dim blnBadQuery As Boolean = False
-        If InStr(strQuery, "DELETE", CompareMethod.Text) <> 0 Then
+        ' Whole words, so that a column such as LastUpdated is not taken for UPDATE
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bDELETE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnBadQuery = True
         End If
-        If InStr(strQuery, "UPDATE", CompareMethod.Text) <> 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bUPDATE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnBadQuery = True
         End If
-        If InStr(strQuery, "INSERT", CompareMethod.Text) <> 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bINSERT\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnBadQuery = True
         End If
-        If InStr(strQuery, "APPEND", CompareMethod.Text) <> 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bAPPEND\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+            blnBadQuery = True
+        End If
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\b(MERGE|DROP|TRUNCATE|ALTER|CREATE|EXEC|EXECUTE|INTO|GRANT|REVOKE|DENY|BACKUP|RESTORE|DBCC|SHUTDOWN|KILL|RECONFIGURE)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnBadQuery = True
         End If
         Return blnBadQuery

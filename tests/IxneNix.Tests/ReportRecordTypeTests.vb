@@ -82,6 +82,17 @@ Public Class ReportRecordTypeTests
         Assert.Equal(4, lstRows.Count)
         Assert.Equal({"3", "1"}, lstRows(2))
         Assert.Equal({"", "3"}, lstRows(3))
+
+        ' a user who runs reports but is no administrator runs the stored templates only
+        Dim strUsername As String = Unique("u")
+        Dim oUser As New OHSContacts With {.SiteID = 1, .Username = strUsername, .Password = "pw", .FirstName = "Rex", .Surname = strUsername, _
+            .IsUser = True, .LogonStatus = True, .Status = True, .CanRunReports = True}
+        oUser.Set_ContactDetails()
+        Dim oReporter As Site = Site.SignedOn(strUsername, "pw")
+        RunReport(oReporter, CStr(Scalar("SELECT Report FROM tbl_Reports WHERE ReportID = " & intID)), "2021-03-01", "2021-03-31")
+        Assert.Equal({"2", "2"}, Rows(oReporter.LastPage)(1))
+        RunReport(oReporter, Template(strTag & "x"), "2021-03-01", "2021-03-31")
+        Assert.Contains("Invalid Report", oReporter.LastPage)
     End Sub
 
     <Fact>
@@ -114,6 +125,13 @@ Public Class ReportRecordTypeTests
         RunReport(oSite, "<SystemReport><Report><Title>t</Title><Query>SELECT 1; DELETE FROM tbl_Reports WHERE ReportID = " & intID & "</Query></Report></SystemReport>", "2021-01-01", "2021-12-31")
         Assert.Contains("Invalid Report", oSite.LastPage)
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = " & intID)))
+        ' the parameters query is checked as well
+        RunReport(oSite, "<SystemReport><ParametersQuery>DELETE FROM tbl_Reports WHERE ReportID = " & intID & "</ParametersQuery><Report><Title>t</Title><Query>SELECT 1</Query></Report></SystemReport>", "2021-01-01", "2021-12-31")
+        Assert.Contains("Invalid Report", oSite.LastPage)
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = " & intID)))
+        ' a column named LastUpdated is no UPDATE, and a value is shown as text
+        RunReport(oSite, "<SystemReport><Report><Title>t</Title><Query><![CDATA[SELECT LastUpdated, '<b>bold</b>' AS Name FROM tbl_Reports WHERE ReportID = " & intID & "]]></Query></Report></SystemReport>", "2021-01-01", "2021-12-31")
+        Assert.Contains("&lt;b&gt;bold&lt;/b&gt;", oSite.LastPage)
     End Sub
 
     <Fact>
