@@ -9,10 +9,11 @@ Public Class HazardDetails
 
     Private Shared _strConnectionString As String
     Private Shared _intRegionID As Integer
-    Private Shared _intHazardID As Integer
-    Private Shared _intSiteID As Integer
+    ' Per thread, so that requests served side by side each keep their own hazard
+    <ThreadStatic()> Private Shared _intHazardID As Integer
+    <ThreadStatic()> Private Shared _intSiteID As Integer
 
-    Private Shared _intSysReplication As Integer
+    <ThreadStatic()> Private Shared _intSysReplication As Integer
     Private _intLoggedByID As Integer
     Private _intUpdatedByID As Integer
     Private _intReportedByID As Integer

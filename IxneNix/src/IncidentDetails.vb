@@ -21,12 +21,13 @@ Public Class IncidentDetails
 
 
     ''' <summary>
-    ''' These fields are Shared. Every IncidentDetails instance and the nested
+    ''' These fields are Shared, the IDs per thread. Every IncidentDetails instance and the nested
     ''' IncidentContactDetails class therefore read and write the same IncidentID, SiteID and
-    ''' SysReplication. Setting or loading one incident changes them for all other instances in the
-    ''' same application domain.
+    ''' SysReplication. Setting or loading one incident changes them for all other instances on the
+    ''' same thread, but not for a request served side by side on another.
     ''' </summary>
-    Private Shared _intRegionID, _intIncidentID, _intSiteID, _intSysReplication As Integer
+    Private Shared _intRegionID As Integer
+    <ThreadStatic()> Private Shared _intIncidentID, _intSiteID, _intSysReplication As Integer
     Private _intLoggedByID, _intUpdatedByID, _intReportedByID, _intReceivedByID, _intLocationID As Integer
     Private _intStatusID, _intConsequenceID, _intLikelihoodID, _intRiskID, _intPriorityID, _intOwnerID As Integer
     Private _intSignOff, _intQuestion7List1, _intQuestion7List2, _intQuestion7List3 As Integer
