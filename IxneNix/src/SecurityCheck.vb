@@ -153,8 +153,8 @@ Public Class SecurityCheck
         strDSN = ConfigurationSettings.AppSettings("DSN")
 
         ' A queue's members are its rows in tbl_QueueUsers; UserID must be set first.
-        strSQL = "SELECT QueueID FROM tbl_QueueUsers WHERE UserID = " & _intUserID.ToString() & " AND QueueID = " & intQueueID.ToString()
-        rdrData = SqlHelper.ExecuteReader(strDSN, CommandType.Text, strSQL)
+        strSQL = "SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @UserID AND QueueID = @QueueID"
+        rdrData = SqlHelper.ExecuteReader(strDSN, CommandType.Text, strSQL, New SqlParameter("@UserID", _intUserID), New SqlParameter("@QueueID", intQueueID))
         blnIsMember = rdrData.Read()
         rdrData.Close()
 

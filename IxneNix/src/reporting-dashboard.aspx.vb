@@ -163,8 +163,8 @@ Public Class reporting_dashboard
             'Get Report Template
             Dim strCustomXML As String
             strCustomXML = Request.Form("txtReport")
-            ' The template is read-only to a user who is not an administrator: he runs a stored report only
-            If Not oSecurityCheck.IsAdministrator AndAlso SqlHelper.ExecuteDataset(strConnect, CommandType.Text, "SELECT ReportID FROM tbl_Reports WHERE REPLACE(Report, CHAR(13), '') = @Report", New SqlClient.SqlParameter("@Report", Replace("" & strCustomXML, vbCr, ""))).Tables(0).Rows.Count = 0 Then strCustomXML = ""
+            ' The template is read-only to a user who is not an administrator (UserType 1, from the lookup above): he runs a stored report only
+            If oSecurityCheck.UserType <> 1 AndAlso SqlHelper.ExecuteDataset(strConnect, CommandType.Text, "SELECT ReportID FROM tbl_Reports WHERE REPLACE(Report, CHAR(13), '') = @Report", New SqlClient.SqlParameter("@Report", Replace("" & strCustomXML, vbCr, ""))).Tables(0).Rows.Count = 0 Then strCustomXML = ""
             strParam(1) = Request.Form("lstParam1")
             strParam(2) = Request.Form("lstParam2")
             strParam(3) = Request.Form("lstParam3")
@@ -1123,19 +1123,7 @@ Public Class reporting_dashboard
     Public Function QueryCheck(ByVal strQuery As String) As Boolean
         Dim blnBadQuery As Boolean = False
         ' Whole words, so that a column such as LastUpdated is not taken for UPDATE
-        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bDELETE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-            blnBadQuery = True
-        End If
-        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bUPDATE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-            blnBadQuery = True
-        End If
-        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bINSERT\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-            blnBadQuery = True
-        End If
-        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bAPPEND\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-            blnBadQuery = True
-        End If
-        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\b(MERGE|DROP|TRUNCATE|ALTER|CREATE|EXEC|EXECUTE|INTO|GRANT|REVOKE|DENY|BACKUP|RESTORE|DBCC|SHUTDOWN|KILL|RECONFIGURE)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\b(DELETE|UPDATE|INSERT|APPEND|MERGE|DROP|TRUNCATE|ALTER|CREATE|EXEC|EXECUTE|INTO|GRANT|REVOKE|DENY|BACKUP|RESTORE|DBCC|SHUTDOWN|KILL|RECONFIGURE)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnBadQuery = True
         End If
         Return blnBadQuery

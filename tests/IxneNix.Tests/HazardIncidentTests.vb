@@ -194,7 +194,7 @@ Public Class HazardIncidentTests
     <Fact>
     Public Sub GotoMailOpensAMailToItsSignedOnUserOnly()
         Dim intMailID As Integer = 1000000000 + New Random().Next(100000000) ' far above the IDs the mail services hand out
-        SqlHelper.ExecuteNonQuery(DSN, CommandType.Text, "INSERT INTO tbl_Mailbox (MailID, SiteID, Subject) VALUES (" & intMailID & ", 1, 'Goto')")
+        SqlHelper.ExecuteNonQuery(DSN, CommandType.Text, "INSERT INTO tbl_Mailbox (MailID, SiteID, Subject) VALUES (@ID, 1, 'Goto')", New SqlClient.SqlParameter("@ID", intMailID))
         Dim strURL As String = "GotoMailWS_vb.asmx/CheckMail?intMailID=" & intMailID & "&intUserID=1&intFMode=0"
         Dim oDoc As XmlDocument = Service(Site.SignedOn(), strURL)
         Assert.Equal({"true", "true"}, {Value(oDoc, "mailvalid"), Value(oDoc, "uservalid")})

@@ -84,7 +84,7 @@ Public Class KnowledgeNewsEventTests
         ' the frames of a record type are open to its queue's members only
         oSite.GetPage("modules/helpdesk_kb/articlesmain.aspx?queueid=1")
         Assert.EndsWith("/denied.aspx", oSite.LastURL)
-        SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationManager.AppSettings("DSN"), CommandType.Text, "INSERT INTO tbl_QueueUsers (UserID, QueueID) SELECT RecNum, 1 FROM tbl_Contacts WHERE Username = '" & strUsername & "'")
+        SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationManager.AppSettings("DSN"), CommandType.Text, "INSERT INTO tbl_QueueUsers (UserID, QueueID) SELECT RecNum, 1 FROM tbl_Contacts WHERE Username = @Username", New SqlClient.SqlParameter("@Username", strUsername))
         For Each strPage As String In {"hotnews/hotnewsmain.aspx?recordtypeid=", "hotnews/news_list.aspx?recordtypeid=", "events/eventsmain.aspx?queueid="}
             oSite.GetPage("modules/" & strPage & "1")
             Assert.DoesNotContain("denied.aspx", oSite.LastURL)
