@@ -838,7 +838,7 @@ Public Class HazardDetails
         End If
 
         If oHazardDetailsNew.PriorityID <> oHazardDetailsOld.PriorityID Then
-            strChanges = "Hazard Priority changed from<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetStatus(oHazardDetailsOld.PriorityID))) & "<br><br>to<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetStatus(oHazardDetailsNew.PriorityID)))
+            strChanges = "Hazard Priority changed from<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetPriority(oHazardDetailsOld.PriorityID))) & "<br><br>to<br><br>" & HttpUtility.HtmlEncode(CStr(Me.GetPriority(oHazardDetailsNew.PriorityID)))
             intAuditID = oAuditLog.Update_AuditLog(oHazardDetailsNew.HazardID, 1, 0, _intSiteID, 121, _intLoggedByID, strChanges, "", "", "", "", "", "", "", 0, 0, 1, 1)
         End If
 
@@ -1086,6 +1086,20 @@ Public Class HazardDetails
         drHazardDetails = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQL)
         If drHazardDetails.Read Then
             strReturnValue = "" & drHazardDetails.Item("Status")
+        End If
+        drHazardDetails.Close()
+        drHazardDetails = Nothing
+        Return strReturnValue
+    End Function
+
+    Public Function GetPriority(ByVal intKeyID As Integer)
+        Dim drHazardDetails As SqlDataReader
+        Dim strReturnValue As String
+
+        strReturnValue = "Unassigned"
+        drHazardDetails = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, "SELECT PriorityDesc FROM tbl_Priority WHERE PriorityID = @PriorityID", New SqlParameter("@PriorityID", intKeyID))
+        If drHazardDetails.Read Then
+            strReturnValue = "" & drHazardDetails.Item("PriorityDesc")
         End If
         drHazardDetails.Close()
         drHazardDetails = Nothing

@@ -1293,7 +1293,7 @@ Public Class IncidentDetails
 
         If oIncidentDetailsNew.PriorityID <> oIncidentDetailsOld.PriorityID Then
 
-            strDetails = "Incident Priority changed from<br><br>" & EncodeText(GetStatus(oIncidentDetailsOld.PriorityID)) & "<br><br>to<br><br>" & EncodeText(GetStatus(oIncidentDetailsNew.PriorityID))
+            strDetails = "Incident Priority changed from<br><br>" & EncodeText(GetPriority(oIncidentDetailsOld.PriorityID)) & "<br><br>to<br><br>" & EncodeText(GetPriority(oIncidentDetailsNew.PriorityID))
             intResult = oAuditLog.Update_AuditLog(oIncidentDetailsNew.IncidentID, 2, 0, _intSiteID, 217, _intLoggedByID, strDetails, "", "", "", "", "", "", "", 0, 0, 1, 1)
 
         End If
@@ -1743,6 +1743,27 @@ Public Class IncidentDetails
         If reader.Read Then
 
             GetStatus = "" & reader("Status")
+
+        End If
+
+        reader.Close()
+        reader = Nothing
+
+    End Function
+
+    Public Function GetPriority(ByVal intKeyID As Integer)
+
+        Const conUNASSIGNED As String = "Unassigned"
+
+        Dim reader As SqlDataReader
+
+        GetPriority = conUNASSIGNED
+
+        reader = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, "SELECT PriorityDesc FROM tbl_Priority WHERE PriorityID = @PriorityID", New SqlParameter("@PriorityID", intKeyID))
+
+        If reader.Read Then
+
+            GetPriority = "" & reader("PriorityDesc")
 
         End If
 

@@ -332,7 +332,7 @@ Public Class manage_article
 
     Public Function Set_CurrentRecordTypes(ByVal intNewsID As Integer)
         'NEW LISTBOX DESIGN
-        oSystemTools.Set_HTMLListBox(lstCurrent, "SELECT tbl_HotNewsPublishing.RecordTypeID, tbl_RecordTypes.RecordType FROM tbl_HotNewsPublishing LEFT OUTER JOIN tbl_RecordTypes ON tbl_HotNewsPublishing.RecordTypeID = tbl_RecordTypes.RecordTypeID  WHERE tbl_HotNewsPublishing.NewsID = " & intNewsID.ToString & " ORDER BY RecordType", "RecordTypeID", "RecordType", False, 0)
+        oSystemTools.Set_HTMLListBox(lstCurrent, "SELECT tbl_kbarticles.RecordTypeID, tbl_RecordTypes.RecordType FROM tbl_kbarticles INNER JOIN tbl_RecordTypes ON tbl_kbarticles.RecordTypeID = tbl_RecordTypes.RecordTypeID  WHERE tbl_kbarticles.ArticleID = " & intNewsID.ToString & " ORDER BY RecordType", "RecordTypeID", "RecordType", False, 0)
     End Function
 
     Public Function Set_Owners(ByVal intListValue As Integer)

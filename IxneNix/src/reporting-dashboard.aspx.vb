@@ -629,7 +629,7 @@ Public Class reporting_dashboard
                         For k = 0 To arrAggregateQueries.Count - 1
                             strReportDetail = CType(arrAggregateQueries(k), String)
                             strReportDetail = ReplaceQueryParameters(blnAvailableParametersQuery, objAvailableParametersQueryResults, intRecordCount - 1, strReportDetail)
-                            objResultsDataSet = SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strReportDetail)
+                            objResultsDataSet.Merge(SqlHelper.ExecuteDataset(strConnect, CommandType.Text, strReportDetail))
                         Next
                     End If
 

@@ -459,7 +459,7 @@ SkipList:
         strKeywords = Replace(strKeywords, "'", "''")
         If boolAny = True Then
             ' for any words loop through the words and "OR" them together
-            strWord = Split(strKeywords, " ")
+            strWord = Split(System.Text.RegularExpressions.Regex.Replace(Trim(strKeywords), " +", " "), " ")
             intWordMax = UBound(strWord) ' number of words - 1
 
         Else
@@ -581,7 +581,7 @@ SkipList:
         strKeywords = Replace(strKeywords, "'", "''")
         If boolAny = True Then
             ' for any words
-            strWord = Split(strKeywords, " ")
+            strWord = Split(System.Text.RegularExpressions.Regex.Replace(Trim(strKeywords), " +", " "), " ")
             intWordMax = UBound(strWord) ' number of words - 1
 
         Else

@@ -513,7 +513,7 @@ Public Class signoff
 
                                             objContact = oHazardDetails.HazardContacts.Item(intContactNumber)
 
-                                            If objContact.Email <> "" Then
+                                            If intContactID <> 0 Then
                                                 blnSendMail = True
                                             End If
 
@@ -647,7 +647,7 @@ Public Class signoff
 
                                             objIncidentContact = oIncidentDetails.IncidentContacts.Item(intContactNumber)
 
-                                            If objIncidentContact.Email <> "" Then
+                                            If intContactID <> 0 Then
                                                 blnSendMail = True
                                             End If
 

@@ -296,6 +296,12 @@ Public Class utils1
                 End If
                 'end of modification to allow better encryption.
 
+                'Characters outside 39 to 126 are passed through as they are, since the cipher covers that range only.
+                If AscW(Mid(strSourceString, intLoopCounter, 1)) < 39 Or AscW(Mid(strSourceString, intLoopCounter, 1)) > 126 Then
+                    strFinalOutput = strFinalOutput & Mid(strSourceString, intLoopCounter, 1)
+                    Continue For
+                End If
+
                 'Get the Ascii code for the "key" character.
                 intKeyValue = Asc(Mid(strKey, intKeyCharCounter, 1)) - 39
 
@@ -348,6 +354,12 @@ Public Class utils1
                     intKeyCharCounter = intLoopCounter - intOutputValue
                 End If
                 'end of modification to allow better encryption.
+
+                'Characters outside 39 to 126 are passed through as they are, since the cipher covers that range only.
+                If AscW(Mid(strSourceString, intLoopCounter, 1)) < 39 Or AscW(Mid(strSourceString, intLoopCounter, 1)) > 126 Then
+                    strFinalOutput = strFinalOutput & Mid(strSourceString, intLoopCounter, 1)
+                    Continue For
+                End If
 
                 'Get the Ascii code for the "key" character.
                 intKeyValue = Asc(Mid(strKey, intKeyCharCounter, 1)) - 39

@@ -32,6 +32,12 @@ Public Class Service1
     End Sub
 
     Private Sub Timer1_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles Timer1.Elapsed
-        oMailIn.CheckForProcessing()
+        If System.Threading.Monitor.TryEnter(oMailIn) Then
+            Try
+                oMailIn.CheckForProcessing()
+            Finally
+                System.Threading.Monitor.Exit(oMailIn)
+            End Try
+        End If
     End Sub
 End Class

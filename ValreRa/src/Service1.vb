@@ -43,8 +43,8 @@ Public Class Service1
     Private components As System.ComponentModel.IContainer
 
     ''' <summary>
-    ''' System.Timers.Timer raises Elapsed on a pool thread. A tick can start while the previous
-    ''' CheckForProcessing is still running.
+    ''' System.Timers.Timer raises Elapsed on a pool thread. A tick that starts while the previous
+    ''' CheckForProcessing is still running skips its pass.
     ''' </summary>
     Friend WithEvents Timer1 As System.Timers.Timer
     ' NOTE: The following procedure is required by the Component Designer  
@@ -92,6 +92,12 @@ Public Class Service1
     End Sub
 
     Private Sub Timer1_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles Timer1.Elapsed
-        oMailOut.CheckForProcessing()
+        If System.Threading.Monitor.TryEnter(oMailOut) Then
+            Try
+                oMailOut.CheckForProcessing()
+            Finally
+                System.Threading.Monitor.Exit(oMailOut)
+            End Try
+        End If
     End Sub
 End Class

@@ -1,7 +1,7 @@
 Imports System.Xml
 Imports IxneNix
 
-' What the build joins: the multiSites section handler, the licence check and the date formats.
+' What the build joins: the multiSites section handler, the licence check, the credential cipher and the date formats.
 Public Class BuildTests
 
     Private Shared Function Section(ByVal strXml As String) As XmlNode
@@ -38,6 +38,14 @@ Public Class BuildTests
         Assert.Equal(strPlain, oUtils.SimpleEncryptDecrypt(oLicense.LicenseKey, 15, 2))
         Assert.False(oLicense.CheckLicenseKey())
         Assert.Equal(0, oLicense.MaxUsers)
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedCredentialsDecryptToWhatWasTyped()
+        Dim oUtils As New utils1
+        For Each strText As String In {"pass word!", "Grüße"}
+            Assert.Equal(strText, oUtils.DecryptString(oUtils.EncryptString(strText)))
+        Next
     End Sub
 
     <Fact>

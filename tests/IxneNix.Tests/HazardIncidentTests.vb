@@ -88,6 +88,7 @@ Public Class HazardIncidentTests
         Assert.Equal(1, AuditCount(intID, 1, 79))
         ' priority and due date changes are filed on the hazard, not on the incident with its number
         Assert.Equal(1, AuditCount(intID, 1, 121))
+        Assert.Equal("Hazard Priority changed from<br><br>Medium<br><br>to<br><br>Urgent", Scalar("SELECT Description FROM tbl_RecordAudit WHERE ParentTypeID = 1 AND ActionID = 121 AND ParentID = " & intID))
         Assert.Equal(1, AuditCount(intID, 1, 122))
         Assert.Equal(0, AuditCount(intID, 2, 121) + AuditCount(intID, 2, 122))
         Assert.Equal(0, AuditCount(intID, 1, 83) + AuditCount(intID, 1, 88))
@@ -98,11 +99,12 @@ Public Class HazardIncidentTests
     <Fact>
     Public Sub IncidentEditAuditsTheChangedFieldsAndQueuesTheClosedMail()
         Dim oSite As Site = Site.SignedOn()
-        Dim intID As Integer = CreateRecord(oSite, "manage_incident.aspx?incidentid=0", New Hashtable From {{"txtDescription", Unique("Forklift")}, {"lstStatus", "2"}})
+        Dim intID As Integer = CreateRecord(oSite, "manage_incident.aspx?incidentid=0", New Hashtable From {{"txtDescription", Unique("Forklift")}, {"lstStatus", "2"}, {"lstPriority", "3"}})
         oSite.GetPage("manage_incident.aspx?incidentid=" & intID)
-        oSite.PostBack(New Hashtable From {{"lstStatus", "3"}, {"txtReferenceNum", "REF-1"},
+        oSite.PostBack(New Hashtable From {{"lstStatus", "3"}, {"lstPriority", "1"}, {"txtReferenceNum", "REF-1"},
             {"ucContact3$txtEmail", "manager@localhost"}, {"ucContact3$cboxClosedNotification", "on"}})
         Assert.Equal(1, AuditCount(intID, 2, 216))
+        Assert.Equal("Incident Priority changed from<br><br>Medium<br><br>to<br><br>Urgent", Scalar("SELECT Description FROM tbl_RecordAudit WHERE ParentTypeID = 2 AND ActionID = 217 AND ParentID = " & intID))
         Assert.Equal(1, AuditCount(intID, 2, 205))
         Assert.Equal(0, AuditCount(intID, 2, 201) + AuditCount(intID, 2, 248))
         Assert.Equal(1, AuditCount(intID, 2, 241))

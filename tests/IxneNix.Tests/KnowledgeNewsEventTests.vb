@@ -53,6 +53,10 @@ Public Class KnowledgeNewsEventTests
         Dim strTitle As String = Unique("K")
         Dim intID As Integer = CreateArticle(oSite, strTitle, "Lock out the press first")
         Assert.Equal("KB" & intID, Scalar("SELECT ArticleNum FROM tbl_kbarticles WHERE ArticleID = " & intID))
+        ' the editor lists the article's own record type, not those of the news item with its number
+        SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationManager.AppSettings("DSN"), CommandType.Text, "INSERT INTO tbl_HotNewsPublishing (NewsID, RecordTypeID) SELECT @ID, 2 WHERE NOT EXISTS (SELECT 1 FROM tbl_HotNewsPublishing WHERE NewsID = @ID AND RecordTypeID = 2)", New SqlClient.SqlParameter("@ID", intID))
+        oSite.GetPage("modules/helpdesk_kb/manage_article.aspx?articleid=" & intID)
+        Assert.Matches("<select[^>]*lstCurrent[^>]*>\s*<option value=""1"">[^<]*</option>\s*</select>", oSite.LastPage)
         ' kb_main carries the search fields kb_search reads and the category ids to tick
         Dim strMain As String = oSite.GetPage("kb_main.aspx")
         Assert.Matches("<form[^>]*action=""kb_search.aspx""", strMain)

@@ -143,6 +143,14 @@ Public Class ReportRecordTypeTests
     End Sub
 
     <Fact>
+    Public Sub DashboardShowsTheRowsOfEveryAggregateQuery()
+        Dim oSite As Site = Site.SignedOn()
+        RunReport(oSite, "<SystemReport><Report><Title>Counts</Title><AggregateQuery><Query>SELECT 'Open' AS Name, 2 AS Num</Query><Query>SELECT 'Closed' AS Name, 3 AS Num</Query></AggregateQuery></Report></SystemReport>", "2021-01-01", "2021-12-31")
+        Assert.Equal({"Open", "2"}, Rows(oSite.LastPage)(1))
+        Assert.Equal({"Closed", "3"}, Rows(oSite.LastPage)(2))
+    End Sub
+
+    <Fact>
     Public Sub DashboardDateRangeOffersTheCurrentYear()
         Dim oSite As Site = Site.SignedOn()
         oSite.GetPage("reporting-dashboard.aspx")

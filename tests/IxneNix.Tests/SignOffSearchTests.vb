@@ -21,7 +21,7 @@ Public Class SignOffSearchTests
     End Function
 
     ' Slots 1-10 named Slot<n>; slot 3 asks for the closed mail
-    Private Shared Function Contacts(ByVal tContact As Type) As Collection
+    Private Shared Function Contacts(ByVal tContact As Type, Optional ByVal intNoEmailSlot As Integer = 0) As Collection
         Dim colContacts As New Collection
         For intSlot As Integer = 1 To 10
             Dim oContact As Object = Activator.CreateInstance(tContact)
@@ -29,29 +29,29 @@ Public Class SignOffSearchTests
             oContact.ContactID = IIf(intSlot = 2 Or intSlot = 3, AdminID(), 0)
             oContact.FirstName = "Slot" & intSlot
             oContact.Surname = "Person"
-            oContact.Email = "slot" & intSlot & "@localhost"
+            oContact.Email = IIf(intSlot = intNoEmailSlot, "", "slot" & intSlot & "@localhost")
             oContact.ClosedNotification = (intSlot = 3)
             colContacts.Add(oContact)
         Next
         Return colContacts
     End Function
 
-    Private Shared Function NewHazard(ByVal strDescription As String, Optional ByVal intRiskID As Integer = 2) As Integer
+    Private Shared Function NewHazard(ByVal strDescription As String, Optional ByVal intRiskID As Integer = 2, Optional ByVal intNoEmailSlot As Integer = 0) As Integer
         Dim oHazard As New HazardDetails With {.ConnectionString = strDSN}
         oHazard.HazardID = New SystemTools With {.ConnectionString = strDSN}.Get_NewHazard()
         oHazard.SiteID = 1 : oHazard.LoggedByID = AdminID() : oHazard.UpdatedByID = AdminID()
         oHazard.Description = strDescription : oHazard.StatusID = 1 : oHazard.RiskID = intRiskID
-        oHazard.HazardContacts = Contacts(GetType(HazardDetails.HazardContactDetails))
+        oHazard.HazardContacts = Contacts(GetType(HazardDetails.HazardContactDetails), intNoEmailSlot)
         oHazard.SetHazardDetails()
         Return oHazard.HazardID
     End Function
 
-    Private Shared Function NewIncident(ByVal strDescription As String, Optional ByVal intLoggedByID As Integer = 0) As Integer
+    Private Shared Function NewIncident(ByVal strDescription As String, Optional ByVal intLoggedByID As Integer = 0, Optional ByVal intNoEmailSlot As Integer = 0) As Integer
         Dim oIncident As New IncidentDetails With {.ConnectionString = strDSN}
         oIncident.IncidentID = New SystemTools With {.ConnectionString = strDSN}.Get_NewIncident()
         oIncident.SiteID = 1 : oIncident.LoggedByID = IIf(intLoggedByID = 0, AdminID(), intLoggedByID) : oIncident.UpdatedByID = AdminID()
         oIncident.Description = strDescription : oIncident.StatusID = 1 : oIncident.ConsequenceID = 4
-        oIncident.IncidentContacts = Contacts(GetType(IncidentDetails.IncidentContactDetails))
+        oIncident.IncidentContacts = Contacts(GetType(IncidentDetails.IncidentContactDetails), intNoEmailSlot)
         oIncident.SetIncidentDetails()
         Return oIncident.IncidentID
     End Function
@@ -126,6 +126,18 @@ Public Class SignOffSearchTests
         Assert.Empty(Audit(intIncidentID, 1).Select("ActionID IN (216, 241, 242)"))
         Assert.Equal(-1, CInt(Value("SELECT SignOff FROM tbl_Incidents WHERE IncidentID = @ID", intIncidentID)))
         Assert.Equal(3, CInt(Value("SELECT StatusID FROM tbl_Incidents WHERE IncidentID = @ID", intIncidentID)))
+    End Sub
+
+    <Fact>
+    Public Sub SignOffWaitsForALaterSignerWithoutAnEmail()
+        Dim oSite As Site = Site.SignedOn()
+        For Each arrRecord() As Object In {New Object() {NewHazard("No mail for slot 3", 2, 3), 1, "Hazards", "HazardID"}, New Object() {NewIncident("No mail for slot 3", 0, 3), 2, "Incidents", "IncidentID"}}
+            Dim strSignOff As String = "SELECT SignOff FROM tbl_" & arrRecord(2) & " WHERE " & arrRecord(3) & " = @ID"
+            Assert.Equal("2", SignNext(oSite, arrRecord(0), arrRecord(1)))
+            Assert.Equal(AdminID(), CInt(Value(strSignOff, arrRecord(0))))
+            Assert.Equal("3", SignNext(oSite, arrRecord(0), arrRecord(1)))
+            Assert.Equal(-1, CInt(Value(strSignOff, arrRecord(0))))
+        Next
     End Sub
 
     <Fact>
@@ -231,6 +243,9 @@ Public Class SignOffSearchTests
         Search(oSite, strToken)
         Assert.Contains("cmdRecordDblClick(this, '" & intFound & "');", Decoded(oSite.LastPage))
         Assert.DoesNotContain("cmdRecordDblClick(this, '" & intOther & "');", Decoded(oSite.LastPage))
+        Assert.Equal(1, RowCount(oSite.LastPage))
+        ' spaces around the words add no word that matches everything
+        Search(oSite, strToken & "  ")
         Assert.Equal(1, RowCount(oSite.LastPage))
 
         Search(oSite, strMany)
